@@ -1,0 +1,12 @@
+''' <summary>
+''' Sealed exception type that is visible only inside this assembly.
+''' </summary>
+Friend NotInheritable Class AppException
+
+  Inherits Exception
+
+  Public Sub New(message As String)
+
+  End Sub
+
+End Class
