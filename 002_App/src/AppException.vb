@@ -7,6 +7,8 @@ Friend NotInheritable Class AppException
 
   Public Sub New(message As String)
 
+    MyBase.New(message)
+
   End Sub
 
 End Class

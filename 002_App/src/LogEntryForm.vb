@@ -27,7 +27,7 @@ Partial Public Class LogEntryForm
     ''' -----------------------------------------------------------------------------
     Public Sub SaveEntry()
         ' Open connection to the database
-        mConn.ConnectionString = My.Forms.MainForm.GetConString()
+        mConn.ConnectionString = My.Forms.MainForm.GetConnectionString()
         ' The same connection object serves every save and is closed at the end, so the next call
         ' can reopen it with a freshly read connection string.
         mConn.Open()

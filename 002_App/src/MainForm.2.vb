@@ -245,7 +245,7 @@ Partial Public Class MainForm
 
                                 '----------------------------------------------------------------
                                 'Get a list of columns to check
-                                columnSpec = Me.ParseColumnSpec(importSpec, ResourceStrings.ReadResourceString(-511277524))
+                                columnSpec = Me.ReadFieldDefinitions(importSpec, ResourceStrings.ReadResourceString(-511277524))
 
                                 ' The columns are visited from last to first, so the fragments
                                 ' for flagged columns are added to the statement in reverse
@@ -320,15 +320,15 @@ Partial Public Class MainForm
 
                                 '----------------------------------------------------------------
                                 'Get the markers
-                                headerStart = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269577)))
-                                headerEnd = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269680)))
-                                headerFieldsStart = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269657)))
-                                headerFieldsEnd = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269745)))
-                                fieldSeparator = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269739)))
-                                recordStart = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269712)))
-                                recordEnd = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269798)))
-                                recordFieldsStart = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269790)))
-                                recordFieldsEnd = Me.DecodeEscapes(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269877)))
+                                headerStart = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269577)))
+                                headerEnd = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269680)))
+                                headerFieldsStart = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269657)))
+                                headerFieldsEnd = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269745)))
+                                fieldSeparator = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269739)))
+                                recordStart = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269712)))
+                                recordEnd = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269798)))
+                                recordFieldsStart = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269790)))
+                                recordFieldsEnd = Me.UnescapeText(Me.LookupValue(importSpec, ResourceStrings.ReadResourceString(-511277524), ResourceStrings.ReadResourceString(-511269877)))
 
                                 '----------------------------------------------------------------
                                 'Open the import file
@@ -351,8 +351,8 @@ Partial Public Class MainForm
                                         ' while the file is read.
                                         Me.DisableControls()
 
-                                        My.Forms.ProgressForm.Show()
-                                        My.Forms.ProgressForm.SetStatus(ResourceStrings.ReadResourceString(-511268922))
+                                        My.Forms.SplashForm.Show()
+                                        My.Forms.SplashForm.SetMessage(ResourceStrings.ReadResourceString(-511268922))
                                         Application.DoEvents()
 
                                         connection.ConnectionString = _connectionString
@@ -864,7 +864,7 @@ Partial Public Class MainForm
                                                                 ' Example: in "id=42;x" the text "=" is at 3, so a
                                                                 ' length of 2 gives Mid from 4 for 2 characters,
                                                                 ' "42".
-                                                                startPos = InStr(recordText, Me.DecodeEscapes(columnSpec(1)(index)))
+                                                                startPos = InStr(recordText, Me.UnescapeText(columnSpec(1)(index)))
 
                                                                 If startPos > 0 Then
                                                                     If IsNumeric(columnSpec(2)(index)) Then
@@ -1032,7 +1032,7 @@ Partial Public Class MainForm
                                                 ' itself, because the shared failure handler is not
                                                 ' reached here.
                                                 transaction.Rollback()
-                                                My.Forms.ProgressForm.Close()
+                                                My.Forms.SplashForm.Close()
                                                 Me.EnableControls()
                                                 Application.DoEvents()
                                             Catch ex As SQLite.SQLiteException
@@ -1313,7 +1313,7 @@ Partial Public Class MainForm
                                                 ' committed together; a failure before this point
                                                 ' rolls all of them back in the handler below.
                                                 transaction.Commit()
-                                                My.Forms.ProgressForm.Close()
+                                                My.Forms.SplashForm.Close()
                                                 Me.EnableControls()
                                                 Application.DoEvents()
                                             Catch ex As SQLite.SQLiteException
@@ -1350,7 +1350,7 @@ Partial Public Class MainForm
                                         If Not transaction Is Nothing Then
                                             transaction.Rollback()
 
-                                            My.Forms.ProgressForm.Close()
+                                            My.Forms.SplashForm.Close()
                                             Me.EnableControls()
                                             Application.DoEvents()
                                         End If
@@ -1393,6 +1393,24 @@ Partial Public Class MainForm
         RunImport = success
 
         Me.WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511264713), True)
+    End Function
+
+    ''' <summary>
+    ''' Turns the escape sequences of a one-line configured text (\t, \r, \n, \\ …) into the
+    ''' characters they stand for. Nothing gives an empty string.
+    ''' </summary>
+    Public Function UnescapeText(ByVal text As String) As String
+        If text Is Nothing Then Return String.Empty
+        Return System.Text.RegularExpressions.Regex.Unescape(text)
+    End Function
+
+    ''' <summary>
+    ''' 1-based position of marker in buffer, compared binary; 0 when it is absent or empty
+    ''' (empty markers are handled by the callers).
+    ''' </summary>
+    Public Function FindMarker(ByVal buffer As String, ByVal marker As String) As Integer
+        If marker = String.Empty Then Return 0
+        Return InStr(1, buffer, marker, CompareMethod.Binary)
     End Function
 
 End Class

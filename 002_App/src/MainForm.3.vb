@@ -27,6 +27,14 @@ Partial Public Class MainForm
         End If
     End Function
     ''' <summary>
+    ''' True when the database file can be written, that is, it is not locked. An empty name
+    ''' stands for the main database.
+    ''' </summary>
+    Public Function CanWriteDatabase(ByVal fileName As String) As Boolean
+        If fileName = String.Empty Then fileName = _dataFolder & ResourceStrings.ReadResourceString(-511278223)
+        Return Not IsFileLocked(fileName)
+    End Function
+    ''' <summary>
     ''' Mirrors _dataFolder &amp; fileName into the per-user folder under _backupRoot. The writer
     ''' lock is held only while a local copy is made, so readers wait for a local file copy rather
     ''' than for the moves into the backup folder. A lock timeout ends the sync without logging.

@@ -24,9 +24,6 @@ Partial Public Class MainForm
 
   ' Used to save connection string
 
-  <DllImport("shell32.dll", EntryPoint:="IsUserAnAdmin")> _
-  Public Shared Function IsUserAnAdmin() As Boolean
-  End Function
 
 #End Region ' Members
 
@@ -566,6 +563,126 @@ Partial Public Class MainForm
     End If
     ReadSetting = value
     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511261158), True)
+  End Function
+
+  ''' <summary>
+  ''' Loads the non-user settings of the local database, the rows FetchSetting reads and SaveSetting
+  ''' writes, into the cache that GetSetting reads; it prepares the form at start and again after a
+  ''' sync changed the settings. A database error is logged and gives False, the cache unchanged.
+  ''' </summary>
+  Public Function UpdateArrivingCheckIn() As Boolean
+    Dim result As Boolean = False
+    Dim loaded As New Dictionary(Of String, String)
+    Dim lockTaken As Boolean
+    Dim command As SQLiteCommand
+    Dim connection As SQLiteConnection = New SQLiteConnection()
+    connection.ConnectionString = _connectionString
+    connection.Open()
+    command = connection.CreateCommand()
+    command.CommandText = "SELECT [Key], Value FROM Setting WHERE IsUserSetting = @IsUserSetting"
+    command.Parameters.AddWithValue("@IsUserSetting", False)
+    lockTaken = False
+    Dim reader As SQLiteDataReader
+    Try
+      _dataLock.AcquireReaderLock(_readTimeout)
+      lockTaken = True
+    Catch ex As Exception
+      Throw New AppException(ResourceStrings.ReadResourceString(-511261546))
+    End Try
+    If lockTaken Then
+      Try
+        reader = command.ExecuteReader()
+        While reader.Read()
+          If IsDBNull(reader(1)) Then
+            loaded(CStr(reader(0))) = String.Empty
+          Else
+            loaded(CStr(reader(0))) = CStr(reader(1))
+          End If
+        End While
+        reader.Close()
+        _settingsCache = loaded
+        result = True
+      Catch ex As SQLiteException
+        WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511261601) & ex.Message, True)
+      Finally
+        command.Dispose()
+        connection.Close()
+      End Try
+      Try
+        _dataLock.ReleaseReaderLock()
+      Catch ex As Exception
+      End Try
+    End If
+    Return result
+  End Function
+
+  ''' <summary>
+  ''' Field definitions of a group and section as five parallel arrays: 0 name, 1 text before the
+  ''' value (or its source), 2 text after it (or its length), 3 type, 4 format. A field is stored as
+  ''' one row of the grouped store that LookupValue reads: its key is the field's position (1, 2,
+  ''' ...) and its value the five parts joined by tabs. Rows with other keys are the group's
+  ''' settings, not fields. No field gives five empty arrays; a lock timeout throws AppException.
+  ''' </summary>
+  Public Function ReadFieldDefinitions( _
+    ByVal groupName As String, _
+    ByVal sectionName As String _
+    ) As String()()
+    Dim fields As New SortedDictionary(Of Integer, String())
+    Dim result(4)() As String
+    Dim lockTaken As Boolean
+    Dim command As SQLiteCommand
+    Dim connection As SQLiteConnection = New SQLiteConnection()
+    connection.ConnectionString = _connectionString
+    connection.Open()
+    command = connection.CreateCommand()
+    command.CommandText = ResourceStrings.ReadResourceString(-511255401)
+    command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), groupName)
+    command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), sectionName)
+    lockTaken = False
+    Dim reader As SQLiteDataReader
+    Try
+      _dataLock.AcquireReaderLock(_readTimeout)
+      lockTaken = True
+    Catch ex As Exception
+      Throw New AppException(ResourceStrings.ReadResourceString(-511261280))
+    End Try
+    If lockTaken Then
+      Try
+        reader = command.ExecuteReader()
+        ' Columns: group, section, key, value.
+        While reader.Read()
+          If IsNumeric(reader(2)) And Not IsDBNull(reader(3)) Then
+            fields(CInt(reader(2))) = CStr(reader(3)).Split(ControlChars.Tab)
+          End If
+        End While
+        reader.Close()
+      Catch ex As SQLiteException
+        WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511261345) & ex.Message, True)
+        Throw New ApplicationException(ResourceStrings.ReadResourceString(-511261324) & ex.Message)
+      Finally
+        command.Dispose()
+        connection.Close()
+      End Try
+      Try
+        _dataLock.ReleaseReaderLock()
+      Catch ex As Exception
+      End Try
+    End If
+    For part As Integer = 0 To 4
+      result(part) = New String(fields.Count - 1) {}
+    Next
+    Dim index As Integer = 0
+    For Each parts As String() In fields.Values
+      For part As Integer = 0 To 4
+        If part <= UBound(parts) Then
+          result(part)(index) = parts(part)
+        Else
+          result(part)(index) = String.Empty
+        End If
+      Next
+      index += 1
+    Next
+    Return result
   End Function
 
 #End Region

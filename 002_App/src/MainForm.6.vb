@@ -582,6 +582,42 @@ Partial Public Class MainForm
 
 
     ''' <summary>
+    ''' Makes sure the backup database opens with its password: when it only opens without one,
+    ''' the password is set. False, without throwing, when it opens neither way.
+    ''' </summary>
+    Public Function PwdDatabaseFile() As Boolean
+        Dim builder As New SQLiteConnectionStringBuilder()
+        builder.DataSource = _backupRoot + ResourceStrings.ReadResourceString(-511274013)
+        builder.FailIfMissing = True
+        builder.Password = ResourceStrings.ReadResourceString(-511273994)
+        If CanOpenDatabase(builder.ToString(), False) Then Return True
+        builder.Remove("Password")
+        Return CanOpenDatabase(builder.ToString(), True)
+    End Function
+
+    ''' <summary>
+    ''' True when the database opens and its schema can be read; with setPassword the backup
+    ''' password is then set on it.
+    ''' </summary>
+    Private Function CanOpenDatabase(ByVal connectionString As String, ByVal setPassword As Boolean) As Boolean
+        Dim connection As New SQLiteConnection(connectionString)
+        Try
+            connection.Open()
+            Dim command As SQLiteCommand = connection.CreateCommand()
+            command.CommandText = "SELECT COUNT(*) FROM sqlite_master"
+            command.ExecuteScalar()
+            command.Dispose()
+            If setPassword Then connection.ChangePassword(ResourceStrings.ReadResourceString(-511273994))
+            Return True
+        Catch ex As Exception
+            Return False
+        Finally
+            connection.Close()
+        End Try
+    End Function
+
+
+    ''' <summary>
     ''' Looks up the item in the database
     ''' </summary>
     ''' <returns>True if the item has an entry in the database</returns>

@@ -406,6 +406,8 @@ Inherits System.Windows.Forms.Form
 
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511258388), True)
 
+        ExitIfAlreadyRunning()
+
         If RunStartupChecks() Then
 
             _secondTimer = New System.Timers.Timer
@@ -435,6 +437,8 @@ Inherits System.Windows.Forms.Form
             _secondHourlyTimer.SynchronizingObject = Me
             AddHandler _secondHourlyTimer.Elapsed, AddressOf OnSecondHourlyTick
             _secondHourlyTimer.Enabled = True
+
+            FocusInput()
 
         Else
             WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511258549), True)
@@ -563,6 +567,58 @@ Inherits System.Windows.Forms.Form
         _clockLabel.Text = _lastUpdate.ToString
 
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511257890), True)
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Runs a sync round: the settings from the backup, then the import.
+    ''' </summary>
+    Public Sub OnFirstHourlyTick(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+
+        _firstHourlyTimer.Enabled = False
+        Synchronize()
+        RunImport()
+        _firstHourlyTimer.Enabled = True
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Runs the retention purges of the main and the log database.
+    ''' </summary>
+    Public Sub OnSecondHourlyTick(ByVal sender As Object, ByVal e As ElapsedEventArgs)
+
+        _secondHourlyTimer.Enabled = False
+        PurgeExpiredRecords()
+        PurgeExpiredFile()
+        _secondHourlyTimer.Enabled = True
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Runs on the background sync thread: the scheduled export, then the copies of the main and
+    ''' the log database in the backup folder. BackupFiles needs a start time to step from.
+    ''' </summary>
+    Public Sub RunSync()
+
+        If _nextSyncTime = Date.MinValue Then _nextSyncTime = Now
+        BackupFiles()
+        SyncFileToCache(ResourceStrings.ReadResourceString(-511278223), _dataLock)
+        SyncFileToCache(ResourceStrings.ReadResourceString(-511273493), _logWriteLock)
+
+    End Sub
+
+
+    ''' <summary>
+    ''' Runs on the background alert thread when the time from GetLastSyncDate has passed: a
+    ''' notifying log entry, which the mail poll sends, then the next alert time.
+    ''' </summary>
+    Public Sub RunAlertCheck()
+
+        WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), "No check-in or check-out by " & _nextAlertTime.ToString, True)
+        _nextAlertTime = GetLastSyncDate()
 
     End Sub
 

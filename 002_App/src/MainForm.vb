@@ -30,17 +30,17 @@ Partial Public Class MainForm
     ''' <summary>
     ''' Shared, so writes from every MainForm instance go through the same lock.
     ''' </summary>
-    Private Shared _dataLock As ReaderWriterLock
+    Private Shared _dataLock As New ReaderWriterLock
     ''' <summary>
     ''' Milliseconds, used by AcquireWriterLock for both database and log writes.
     ''' </summary>
     Private Shared _writeTimeout As Integer
-    Private Shared _logWriteLock As ReaderWriterLock
+    Private Shared _logWriteLock As New ReaderWriterLock
     ''' <summary>
     ''' SyncLock throws on Nothing, so these must be assigned before the first log call.
     ''' </summary>
-    Private Shared _logBufferLock As Object
-    Private Shared _dbSyncRoot As Object
+    Private Shared _logBufferLock As New Object
+    Private Shared _dbSyncRoot As New Object
 
 
     '**Method to return connection string for e.g. logging dialog
@@ -324,26 +324,26 @@ Partial Public Class MainForm
 
 
                 '**Set values
-                My.Forms.SettingsForm.Prepare(True, String.Empty, String.Empty)
+                My.Forms.LogEntryForm.SetMode(True, String.Empty, String.Empty)
 
                 '*Show dialog
                 If Mid(_appDirectory, Len(_appDirectory), 1) <> Path.DirectorySeparatorChar Then
                     ' Both branches test the same file; they differ only in whether a separator
-                    ' must be added. SetDataFolder receives the current _dataFolder only when that
+                    ' must be added. SetPath receives the current _dataFolder only when that
                     ' file exists.
                     If File.Exists(_appDirectory & Path.DirectorySeparatorChar & ResourceStrings.ReadResourceString(-511271236)) Then
-                        My.Forms.SettingsForm.SetDataFolder(_dataFolder)
+                        My.Forms.LogEntryForm.SetPath(_dataFolder)
                     End If
                 Else
                     If File.Exists(_appDirectory & ResourceStrings.ReadResourceString(-511271236)) Then
-                        My.Forms.SettingsForm.SetDataFolder(_dataFolder)
+                        My.Forms.LogEntryForm.SetPath(_dataFolder)
                     End If
                 End If
-                My.Forms.SettingsForm.ShowDialog()
+                My.Forms.LogEntryForm.ShowDialog()
 
 
                 '*Return the dialog result and take action based on it
-                If Not My.Forms.SettingsForm.IsConfirmed() Then
+                If Not My.Forms.LogEntryForm.IsConfirmed() Then
                     ' Cancelling first-time setup removes the database just created, so the next
                     ' start creates it again and shows the dialog again.
                     File.Delete(dbFile)
@@ -394,8 +394,8 @@ Partial Public Class MainForm
 
                 '*Show dialog and return the result
                 _backupRoot = FetchSetting(ResourceStrings.ReadResourceString(-511276444))
-                My.Forms.SettingsForm.Prepare(False, _currentUser, _backupRoot)
-                My.Forms.SettingsForm.ShowDialog()
+                My.Forms.LogEntryForm.SetMode(False, _currentUser, _backupRoot)
+                My.Forms.LogEntryForm.ShowDialog()
 
             End If
 
@@ -415,7 +415,7 @@ Partial Public Class MainForm
             End If
 
             '*Prepare the form
-            Me.PrepareForm()
+            Me.UpdateArrivingCheckIn()
 
             '*Synchronize and check the result
             If Synchronize() > 0 Then
@@ -424,7 +424,7 @@ Partial Public Class MainForm
             Else
 
                 '*Reset links and prepare form
-                Me.PrepareForm()
+                Me.UpdateArrivingCheckIn()
                 ' DoEvents lets the form repaint between preparing and arranging the controls.
                 Application.DoEvents()
                 Me.LayoutControls()
@@ -436,8 +436,8 @@ Partial Public Class MainForm
                     '*Disable controls
                     Me.DisableControls()
                     '*Show dialog that the databasefile is locked
-                    My.Forms.WaitForm.Show()
-                    My.Forms.WaitForm.SetMessage((ResourceStrings.ReadResourceString(-511272759)))
+                    My.Forms.SplashForm.Show()
+                    My.Forms.SplashForm.SetMessage((ResourceStrings.ReadResourceString(-511272759)))
 
 
                     ' Waits until the database can be written. Each round sleeps 50 × 100 ms with
@@ -491,7 +491,7 @@ Partial Public Class MainForm
                     End If
 
                     '*Close dialog that the databasefile is locked
-                    My.Forms.WaitForm.Close()
+                    My.Forms.SplashForm.Close()
 
                 End If
 
