@@ -12,6 +12,15 @@ Partial Public Class DatabaseWatchForm2
     Private refreshMilliseconds As Integer = 5000
     Private lastUpdateString As String
 
+    ' Check-in rows: first name, second name, participant number, checkout time and survey
+    ' completed. The admin view also lists the rows marked deleted.
+    Private Const CheckInColumns As String = "SELECT FirstName, SecondName, ParticipantNum, CheckoutTime, SurveyCompleted FROM CheckIn"
+    Private Const CountSQL As String = "SELECT COUNT(*) FROM CheckIn"
+    Private Const CountSQLNonAdmin As String = "SELECT COUNT(*) FROM CheckIn WHERE GhostDeleted = $ghoatdeleted"
+    Private Const SelectSQL As String = CheckInColumns & " ORDER BY FirstName, SecondName"
+    Private Const SelectSQLNonAdmin As String = CheckInColumns & " WHERE GhostDeleted = $ghoatdeleted ORDER BY FirstName, SecondName"
+    Private Const DateStringFormat As String = "yyyy-MM-dd HH:mm:ss"
+
     Public Sub New()
         MyBase.New()
 
@@ -117,7 +126,7 @@ Partial Public Class DatabaseWatchForm2
         myCommand.Parameters.AddWithValue("$ghoatdeleted", False)
         Try
             Dim dr As SQLiteDataReader = myCommand.ExecuteReader()
-            If dr.HasRows Then
+            If dr.Read() Then
                 i = dr(0)
             End If
             dr.Close()

@@ -15,14 +15,6 @@ Partial Public Class MainForm
     Private _activeValues As Dictionary(Of String, String)
 
     ''' <summary>
-    ''' Declared through P/Invoke; the body stays empty because the call goes to the shell32 export.
-    ''' The Win32 BOOL result marshals to Boolean by default.
-    ''' </summary>
-    <DllImport("shell32.dll", EntryPoint:="IsUserAnAdmin")>
-    Public Shared Function IsUserAnAdmin() As Boolean
-    End Function
-
-    ''' <summary>
     ''' Returns one entry per row of the first query, in query order. An entry stays Nothing when
     ''' the second lookup finds no row for it. When there are no rows, or the first query fails
     ''' before any row, the result is an empty array.
@@ -572,6 +564,42 @@ Partial Public Class MainForm
 
         command.Dispose()
         connection.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Imports the global settings a local file holds, one "key=value" a line, into the shared
+    ''' database through the insert InitializeDatabase uses, then deletes the file when asked. A
+    ''' missing file imports nothing. A SQLite error shows a message and the next line is tried.
+    ''' </summary>
+    Public Sub ImportFile(ByVal fileName As String, ByVal deleteAfter As Boolean)
+        If Not IO.File.Exists(fileName) Then Return
+
+        Dim connection As New SQLiteConnection
+        connection.ConnectionString = _connectionString
+        connection.Open()
+
+        Dim command As SQLiteCommand = connection.CreateCommand
+        command.CommandText = ResourceStrings.A(642326393)
+        For Each line As String In IO.File.ReadAllLines(fileName)
+            Dim parts() As String = line.Split(New Char() {"="c}, 2)
+            If parts.Length = 2 Then
+                command.Parameters.Clear()
+                command.Parameters.AddWithValue(ResourceStrings.A(642343423), True)
+                command.Parameters.AddWithValue(ResourceStrings.A(642343070), String.Empty)
+                command.Parameters.AddWithValue(ResourceStrings.A(642343238), parts(0))
+                command.Parameters.AddWithValue(ResourceStrings.A(642343052), parts(1))
+                Try
+                    command.ExecuteNonQuery()
+                Catch ex As SQLiteException
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly, ResourceStrings.A(642341798))
+                End Try
+            End If
+        Next
+
+        command.Dispose()
+        connection.Close()
+
+        If deleteAfter Then IO.File.Delete(fileName)
     End Sub
 
 End Class

@@ -13,10 +13,6 @@ Partial Public Class MainForm
     Private _dataGrid As DataGridView
     Private _dateRangeCheck As CheckBox
 
-    '------------------- For Administrator ------------------
-
-    Declare Function IsUserAnAdmin Lib "shell32.dll" Alias "IsUserAnAdmin" () As Boolean
-
     'Hàm cập nhật Table Setting theo Section
     Public Sub SaveSettings(ByVal configSection As String)
         Dim conn As New SQLiteConnection
@@ -424,7 +420,7 @@ Partial Public Class MainForm
     Public Function ConfirmNameChange() As Boolean
         Dim CheckValue As Boolean = True
         If Me._dateRangeCheck.Checked = True Then
-            If Me._endPicker.Value > Me._startPicker.Value Then
+            If Me._endPicker.Value <= Me._startPicker.Value Then
                 MsgBox("Ngày giờ kết thúc phải lớn hơn ngày giờ bắt đầu.", MsgBoxStyle.Exclamation, "Quản trị")
                 CheckValue = False
             End If
@@ -563,6 +559,189 @@ Partial Public Class MainForm
             Me._canContinue = False
             Application.Exit()
         End If
+    End Sub
+
+    Public Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs)
+        RunStartupCheck()
+    End Sub
+
+    ''' <summary>
+    ''' Creates _pathCache with its default keys.
+    ''' </summary>
+    Public Sub InitializeSettings()
+        InitLabelDefaults(_pathCache)
+    End Sub
+
+    ''' <summary>
+    ''' A new dictionary with the default keys of an editor; configOldPriceName is read by the
+    ''' change checks.
+    ''' </summary>
+    Public Sub InitLabelDefaults(ByRef values As Dictionary(Of String, String))
+        values = New Dictionary(Of String, String)
+        values.Add("configOldPriceName", String.Empty)
+    End Sub
+
+    Public Sub InitSecondaryDefaults(ByRef values As Dictionary(Of String, String))
+        InitLabelDefaults(values)
+    End Sub
+
+    Public Sub ShowValueMap()
+        ShowValues(_pathCache)
+    End Sub
+
+    Public Sub ShowSettings()
+        ShowValues(_nameCache)
+    End Sub
+
+    Public Sub ShowProfile()
+        ShowValues(_profileValues)
+    End Sub
+
+    ''' <summary>
+    ''' Lists the entries of the editor chosen last, key and value, in the list view.
+    ''' </summary>
+    Private Sub ShowValues(ByVal values As Dictionary(Of String, String))
+        _valuesView.Items.Clear()
+        For Each entry As KeyValuePair(Of String, String) In values
+            _valuesView.Items.Add(New ListViewItem(New String() {entry.Key, entry.Value}))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' An editor's buttons work only while something is chosen in it.
+    ''' </summary>
+    Public Sub UpdateControls()
+        Dim hasEntry As Boolean = _comboList.SelectedIndex >= 0
+        _saveValueMapButton.Enabled = hasEntry
+        _deleteItemButton.Enabled = hasEntry
+        _removeAllButton.Enabled = hasEntry
+        _deleteBackupButton.Enabled = hasEntry
+        _saveSettingsButton.Enabled = _comboCategoryTarget.SelectedIndex >= 0
+        _saveProfileButton.Enabled = _profileCombo.SelectedIndex >= 0
+    End Sub
+
+    ''' <summary>
+    ''' The list view takes the width of its page and the height left below the main tabs.
+    ''' </summary>
+    Public Sub ExpandListView()
+        Dim page As Control = _valuesView.Parent
+        _valuesView.Size = New Size(page.ClientSize.Width - 2 * _valuesView.Left, page.ClientSize.Height - _valuesView.Top - 6)
+    End Sub
+
+    Public Sub DesignListView()
+        _valuesView.View = View.Details
+        _valuesView.FullRowSelect = True
+        _valuesView.GridLines = True
+        _valuesView.Columns.Clear()
+        _valuesView.Columns.Add("Key", _valuesView.ClientSize.Width \ 3)
+        _valuesView.Columns.Add("Value", _valuesView.ClientSize.Width - _valuesView.ClientSize.Width \ 3 - 4)
+    End Sub
+
+    Public Sub ActivateForm()
+        Me.Enabled = True
+        Me.Activate()
+    End Sub
+
+    Private _choosing As Boolean
+    Private _lastChoices As New Dictionary(Of ComboBox, Integer)
+
+    ''' <summary>
+    ''' True when the combo box may move to its new choice: with an old choice, confirm runs while
+    ''' the box still shows it, and a refusal keeps it.
+    ''' </summary>
+    Private Function LeaveChoice(ByVal combo As ComboBox, ByVal confirm As Func(Of Boolean)) As Boolean
+        If _choosing Then Return False
+        Dim chosen As Integer = combo.SelectedIndex
+        Dim previous As Integer = -1
+        _lastChoices.TryGetValue(combo, previous)
+        If chosen >= 0 And previous >= 0 And previous < combo.Items.Count Then
+            _choosing = True
+            combo.SelectedIndex = previous
+            Dim leave As Boolean = confirm()
+            If leave Then combo.SelectedIndex = chosen
+            _choosing = False
+            If Not leave Then Return False
+        End If
+        _lastChoices(combo) = chosen
+        Return chosen >= 0
+    End Function
+
+    Public Sub OnValueMapChosen(ByVal sender As Object, ByVal e As EventArgs)
+        If LeaveChoice(_comboList, AddressOf ConfirmNameChange) Then
+            LoadValueMap(_comboList.Text)
+            ShowValueMap()
+        End If
+        UpdateControls()
+    End Sub
+
+    Public Sub OnSettingsChosen(ByVal sender As Object, ByVal e As EventArgs)
+        If LeaveChoice(_comboCategoryTarget, AddressOf ConfirmSettingsChange) Then
+            LoadSettings(_comboCategoryTarget.Text)
+            ShowSettings()
+        End If
+        UpdateControls()
+    End Sub
+
+    Public Sub OnProfileChosen(ByVal sender As Object, ByVal e As EventArgs)
+        If LeaveChoice(_profileCombo, AddressOf ConfirmProfileChange) Then
+            LoadProfile(_profileCombo.Text)
+            ShowProfile()
+        End If
+        UpdateControls()
+    End Sub
+
+    Public Sub OnSaveValueMapClick(ByVal sender As Object, ByVal e As EventArgs)
+        SaveEntries(_comboList.Text, _pathCache)
+    End Sub
+
+    Public Sub OnDeleteItemClick(ByVal sender As Object, ByVal e As EventArgs)
+        DeleteItem(_comboList.Text)
+    End Sub
+
+    Public Sub OnRemoveAllClick(ByVal sender As Object, ByVal e As EventArgs)
+        RemoveAllBy(_comboList.Text)
+    End Sub
+
+    Public Sub OnDeleteBackupClick(ByVal sender As Object, ByVal e As EventArgs)
+        DeleteBackup(_comboList.Text)
+    End Sub
+
+    Public Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As EventArgs)
+        FillPrimaryStatus()
+        SaveSettings(_comboCategoryTarget.Text)
+    End Sub
+
+    Public Sub OnSaveProfileClick(ByVal sender As Object, ByVal e As EventArgs)
+        FillSecondaryStatus()
+        SaveProfileEntries(_profileCombo.Text, _profileValues)
+    End Sub
+
+    ''' <summary>
+    ''' Puts the advanced and diagnostics pages back, or takes them out again.
+    ''' </summary>
+    Public Sub OnExtraTabsClick(ByVal sender As Object, ByVal e As EventArgs)
+        If _extraTabsVisible Then
+            _detailTabs.TabPages.Remove(_advancedTab2)
+            _detailTabs.TabPages.Remove(_diagnosticsTab)
+        Else
+            _detailTabs.TabPages.Add(_advancedTab2)
+            _detailTabs.TabPages.Add(_diagnosticsTab)
+        End If
+        _extraTabsVisible = Not _extraTabsVisible
+    End Sub
+
+    Public Sub OnWatchClick(ByVal sender As Object, ByVal e As EventArgs)
+        Using watch As New DatabaseWatchForm2
+            watch.SetDatabasePath(_currentPath & ResourceStrings.GetString(642349181))
+            watch.ShowDialog()
+        End Using
+    End Sub
+
+    Public Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs)
+        Using about As New AboutForm
+            about.ShowVersionInfo(String.Empty)
+            about.ShowDialog()
+        End Using
     End Sub
 
 End Class

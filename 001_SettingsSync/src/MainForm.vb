@@ -89,19 +89,19 @@ Partial Public Class MainForm
 
             If Mid(_appDirectory, Len(_appDirectory), 1) <> System.IO.Path.DirectorySeparatorChar Then
                 If System.IO.File.Exists(_appDirectory & System.IO.Path.DirectorySeparatorChar & ResourceStrings.GetString(642349078)) Then
-                    My.Forms.SharedPathForm.SetInitialPath(_baseName)
+                    My.Forms.ConnectionSettingsForm.Path = _baseName
                 End If
             Else
                 If System.IO.File.Exists(_appDirectory & ResourceStrings.GetString(642349078)) Then
-                    My.Forms.SharedPathForm.SetInitialPath(_baseName)
+                    My.Forms.ConnectionSettingsForm.Path = _baseName
                 End If
             End If
 
-            My.Forms.SharedPathForm.SetOptions(False, True)
-            My.Forms.SharedPathForm.ShowDialog()
+            My.Forms.ConnectionSettingsForm.ApplyOptions(False, True)
+            My.Forms.ConnectionSettingsForm.ShowDialog()
 
-            If My.Forms.SharedPathForm.Accepted() Then
-                _currentPath = My.Forms.SharedPathForm.SelectedPath()
+            If My.Forms.ConnectionSettingsForm.IsAccepted() Then
+                _currentPath = My.Forms.ConnectionSettingsForm.Path
 
                 If System.IO.Directory.Exists(_currentPath) Then
                     Dim sharedpathconfigfile As System.IO.StreamWriter = New System.IO.StreamWriter(sharedpathconfigfilename)
@@ -123,12 +123,12 @@ Partial Public Class MainForm
             Dim bControlKeyDown As Boolean = (Control.ModifierKeys And Keys.Control) <> 0
 
             If Me.HasCommandLineArg(ResourceStrings.GetString(642349170)) Or (bShiftKeyDown And bAltGrKeyDown And bControlKeyDown) Then
-                My.Forms.SharedPathForm.SetOptions(True, True)
-                My.Forms.SharedPathForm.SetInitialPath(_currentPath)
-                My.Forms.SharedPathForm.ShowDialog()
+                My.Forms.ConnectionSettingsForm.ApplyOptions(True, True)
+                My.Forms.ConnectionSettingsForm.Path = _currentPath
+                My.Forms.ConnectionSettingsForm.ShowDialog()
 
-                If My.Forms.SharedPathForm.Accepted() Then
-                    sNewSharedPath = My.Forms.SharedPathForm.SelectedPath()
+                If My.Forms.ConnectionSettingsForm.IsAccepted() Then
+                    sNewSharedPath = My.Forms.ConnectionSettingsForm.Path
 
                     If System.IO.Directory.Exists(sNewSharedPath) Then
                         _currentPath = sNewSharedPath
@@ -197,9 +197,9 @@ Partial Public Class MainForm
 
                                 If bUpgradeSharedVersion Then
                                     If oldInstFolder = ResourceStrings.GetString(642344305) Then
-                                        Me.StartUpgrade(ResourceStrings.GetString(642344319), ResourceStrings.GetString(642344338), {oldInstFolder, _currentPath})
+                                        Call New App.MainForm().LaunchElevated(ResourceStrings.GetString(642344319), ResourceStrings.GetString(642344338), {oldInstFolder, _currentPath})
                                     Else
-                                        Me.StartUpgrade(ResourceStrings.GetString(642344319), ResourceStrings.GetString(642344321), {oldInstFolder, _currentPath})
+                                        Call New App.MainForm().LaunchElevated(ResourceStrings.GetString(642344319), ResourceStrings.GetString(642344321), {oldInstFolder, _currentPath})
                                     End If
                                 End If
                             End If
@@ -215,9 +215,9 @@ Partial Public Class MainForm
                     ImportFile(_baseName & ResourceStrings.GetString(642344048), True)
                     _currentCode = ReadValue(ResourceStrings.GetString(642344038))
                     If _currentCode <> String.Empty Then
-                        My.Forms.LoginForm.SetUser(_currentCode)
-                        My.Forms.LoginForm.ShowDialog()
-                        If Not My.Forms.LoginForm.IsAuthenticated() Then
+                        My.Forms.PasswordPromptForm.SetExpectedPassword(_currentCode)
+                        My.Forms.PasswordPromptForm.ShowDialog()
+                        If Not My.Forms.PasswordPromptForm.IsPasswordMatch() Then
                             _canContinue = False
                             Close()
                         End If
@@ -244,7 +244,7 @@ Partial Public Class MainForm
                     _detailTabs.Enabled = False
                 End If
 
-                UpdateDifferences()
+                SaveOptions()
                 LoadListItems()
                 ReloadCategories()
                 ReloadSelectors()
@@ -466,7 +466,7 @@ Partial Public Class MainForm
         For I = Exp - 1 To 0 Step -1
             Fact = Fix(Remainder / (253 ^ I))
             Remainder = Remainder - (Fact * (253 ^ I))
-            CompString = CompString & System.Convert.ToChar(Fact + 1)
+            CompString = CompString & System.Convert.ToChar(Fact + 1UL)
         Next
         Return CompString
     End Function
@@ -533,6 +533,52 @@ Partial Public Class MainForm
         sdbConnection.Close()
 
         Return sResult
+    End Function
+
+    ''' <summary>
+    ''' Reads a global row, the kind InitializeDatabase writes (flag True, empty name), with the
+    ''' statement GetValue uses for a user's rows. No row gives an empty string.
+    ''' </summary>
+    Public Function ReadValue(ByVal key As String) As String
+        Return QueryFirstValue(ResourceStrings.A(642325713), New SQLiteParameter(ResourceStrings.A(642343423), True), New SQLiteParameter(ResourceStrings.A(642343070), String.Empty), New SQLiteParameter(ResourceStrings.A(642343238), key))
+    End Function
+
+    ''' <summary>
+    ''' The version of the shared database: the row InitializeDatabase stores and the updater
+    ''' rewrites. No row gives an empty string.
+    ''' </summary>
+    Public Function QueryString() As String
+        Return QueryFirstValue("SELECT Version FROM Version")
+    End Function
+
+    ''' <summary>
+    ''' The first column of the first row, or an empty string. A SQLite error shows a message.
+    ''' </summary>
+    Private Function QueryFirstValue(ByVal sql As String, ByVal ParamArray parameters() As SQLiteParameter) As String
+        Dim connection As New SQLiteConnection
+        Dim result As String = String.Empty
+
+        connection.ConnectionString = _connectionString
+        connection.Open()
+
+        Dim command As SQLiteCommand = connection.CreateCommand
+        command.CommandText = sql
+        command.Parameters.AddRange(parameters)
+
+        Try
+            Dim reader As SQLiteDataReader = command.ExecuteReader()
+            If reader.Read() Then
+                result = CStr(reader.Item(0))
+            End If
+            reader.Close()
+        Catch ex As SQLiteException
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, ResourceStrings.A(642341798))
+        End Try
+
+        command.Dispose()
+        connection.Close()
+
+        Return result
     End Function
 
     Public Sub SaveOptions()
