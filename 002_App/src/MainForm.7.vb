@@ -613,12 +613,15 @@ Inherits System.Windows.Forms.Form
 
     ''' <summary>
     ''' Runs on the background alert thread when the time from GetLastSyncDate has passed: a
-    ''' notifying log entry, which the mail poll sends, then the next alert time.
+    ''' notifying log entry, which the mail poll sends, then the next alert time. While no newer
+    ''' time is due, no alert stays scheduled until the next check-in or check-out sets one.
     ''' </summary>
     Public Sub RunAlertCheck()
 
-        WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), "No check-in or check-out by " & _nextAlertTime.ToString, True)
+        Dim alertTime As Date = _nextAlertTime
+        WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), "No check-in or check-out by " & alertTime.ToString, True)
         _nextAlertTime = GetLastSyncDate()
+        If _nextAlertTime <= alertTime Then _nextAlertTime = Date.MinValue
 
     End Sub
 
