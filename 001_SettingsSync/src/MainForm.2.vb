@@ -504,33 +504,7 @@ Partial Public Class MainForm
     ''' matches or the query fails.
     ''' </summary>
     Public Function GetValue(ByVal key As String, ByVal description As String) As String
-        Dim connection As New SQLiteConnection
-        Dim result As String = String.Empty
-
-        connection.ConnectionString = _connectionString
-        connection.Open()
-
-        Dim command As SQLiteCommand = connection.CreateCommand
-        command.CommandText = ResourceStrings.A(642325713)
-
-        command.Parameters.AddWithValue(ResourceStrings.A(642343423), False)
-        command.Parameters.AddWithValue(ResourceStrings.A(642343070), key)
-        command.Parameters.AddWithValue(ResourceStrings.A(642343238), description)
-
-        Try
-            Dim reader As SQLiteDataReader = command.ExecuteReader()
-            If reader.Read() Then
-                result = CStr(reader.Item(0))
-            End If
-            reader.Close()
-        Catch ex As SQLiteException
-            MsgBox(ex.Message, MsgBoxStyle.OkOnly, ResourceStrings.A(642341798))
-        End Try
-
-        command.Dispose()
-        connection.Close()
-
-        Return result
+        Return QueryFirstValue(ResourceStrings.A(642325713), New SQLiteParameter(ResourceStrings.A(642343423), False), New SQLiteParameter(ResourceStrings.A(642343070), key), New SQLiteParameter(ResourceStrings.A(642343238), description))
     End Function
 
     ''' <summary>
