@@ -74,13 +74,7 @@ Public Class AppTests
         Dim fileName As String = folder & ResourceStrings.ReadResourceString(-511274013)
         Dim builder As New SQLiteConnectionStringBuilder()
         builder.DataSource = fileName
-        Using connection As New SQLiteConnection(builder.ToString())
-            connection.Open()
-            Using command As SQLiteCommand = connection.CreateCommand()
-                command.CommandText = "CREATE TABLE t (x INTEGER)"
-                command.ExecuteNonQuery()
-            End Using
-        End Using
+        TestDatabase.Execute(builder.ToString(), "CREATE TABLE t (x INTEGER)")
 
         Dim form As New App.MainForm()
         GetType(App.MainForm).GetField("_backupRoot", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(form, folder)

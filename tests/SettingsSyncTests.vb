@@ -46,6 +46,28 @@ Public Class SettingsSyncTests
         Assert.Equal(String.Empty, form.ValidatePrimaryGrid())
     End Sub
 
+    Private Shared Function Cache(ByVal form As SettingsSync.MainForm, ByVal fieldName As String) As Dictionary(Of String, String)
+        Return CType(GetType(SettingsSync.MainForm).GetField(fieldName, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), Dictionary(Of String, String))
+    End Function
+
+    <Fact>
+    Public Sub SettingsSaveStoresTheSettingsAndNotTheValueMap()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db")
+        TestDatabase.Execute("Data Source=" & fileName, "CREATE TABLE Setting ([Section] TEXT, [Key] TEXT, Value TEXT, [Description] TEXT)")
+        Dim form As New SettingsSync.MainForm()
+        GetType(SettingsSync.MainForm).GetField("_connectionString", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(form, "Data Source=" & fileName)
+        form.InitializeSettings()
+        Cache(form, "_pathCache")("map") = "M"
+        form.LoadSettings(String.Empty)
+        Cache(form, "_nameCache")("printer") = "P1"
+
+        form.OnSaveSettingsClick(Nothing, EventArgs.Empty)
+        form.LoadSettings(String.Empty)
+        Assert.Equal("P1", Cache(form, "_nameCache")("printer"))
+        Assert.False(Cache(form, "_nameCache").ContainsKey("map"))
+        File.Delete(fileName)
+    End Sub
+
     <Fact>
     Public Sub ConnectionSettingsAcceptAnExistingFolderAndCheckMailAddresses()
         Dim settings As New SettingsSync.ConnectionSettingsForm()
@@ -73,16 +95,10 @@ Public Class SettingsSyncTests
         Dim builder As New SQLiteConnectionStringBuilder()
         builder.DataSource = fileName
         builder.Password = "YOUR_DATABASE_PASSWORD"
-        Using connection As New SQLiteConnection(builder.ToString())
-            connection.Open()
-            Using command As SQLiteCommand = connection.CreateCommand()
-                command.CommandText = "CREATE TABLE CheckIn (FirstName TEXT, SecondName TEXT, ParticipantNum TEXT, CheckoutTime DATETIME, SurveyCompleted DATETIME, GhostDeleted BOOLEAN);" &
-                    "INSERT INTO CheckIn VALUES ('Ann', 'Lee', '7', '2026-12-15 10:00:00', NULL, 0);" &
-                    "INSERT INTO CheckIn VALUES ('Bob', 'Ray', '8', NULL, NULL, 0);" &
-                    "INSERT INTO CheckIn VALUES ('Cid', 'Fox', '9', NULL, NULL, 1);"
-                command.ExecuteNonQuery()
-            End Using
-        End Using
+        TestDatabase.Execute(builder.ToString(), "CREATE TABLE CheckIn (FirstName TEXT, SecondName TEXT, ParticipantNum TEXT, CheckoutTime DATETIME, SurveyCompleted DATETIME, GhostDeleted BOOLEAN);" &
+            "INSERT INTO CheckIn VALUES ('Ann', 'Lee', '7', '2026-12-15 10:00:00', NULL, 0);" &
+            "INSERT INTO CheckIn VALUES ('Bob', 'Ray', '8', NULL, NULL, 0);" &
+            "INSERT INTO CheckIn VALUES ('Cid', 'Fox', '9', NULL, NULL, 1);")
 
         Using watch As New SettingsSync.DatabaseWatchForm2()
             watch.SetDatabasePath(fileName)

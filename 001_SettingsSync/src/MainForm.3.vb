@@ -563,6 +563,7 @@ Partial Public Class MainForm
 
     Public Sub OnFormLoad(ByVal sender As Object, ByVal e As EventArgs)
         RunStartupCheck()
+        UpdateControls()
     End Sub
 
     ''' <summary>
@@ -652,8 +653,8 @@ Partial Public Class MainForm
     Private Function LeaveChoice(ByVal combo As ComboBox, ByVal confirm As Func(Of Boolean)) As Boolean
         If _choosing Then Return False
         Dim chosen As Integer = combo.SelectedIndex
-        Dim previous As Integer = -1
-        _lastChoices.TryGetValue(combo, previous)
+        Dim previous As Integer
+        If Not _lastChoices.TryGetValue(combo, previous) Then previous = -1
         If chosen >= 0 And previous >= 0 And previous < combo.Items.Count Then
             _choosing = True
             combo.SelectedIndex = previous
@@ -691,7 +692,7 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub OnSaveValueMapClick(ByVal sender As Object, ByVal e As EventArgs)
-        SaveEntries(_comboList.Text, _pathCache)
+        SaveSettings(_comboList.Text)
     End Sub
 
     Public Sub OnDeleteItemClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -708,7 +709,7 @@ Partial Public Class MainForm
 
     Public Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As EventArgs)
         FillPrimaryStatus()
-        SaveSettings(_comboCategoryTarget.Text)
+        SaveEntries(_comboCategoryTarget.Text, _nameCache)
     End Sub
 
     Public Sub OnSaveProfileClick(ByVal sender As Object, ByVal e As EventArgs)
@@ -731,10 +732,10 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub OnWatchClick(ByVal sender As Object, ByVal e As EventArgs)
-        Using watch As New DatabaseWatchForm2
-            watch.SetDatabasePath(_currentPath & ResourceStrings.GetString(642349181))
-            watch.ShowDialog()
-        End Using
+        Dim watch As New DatabaseWatchForm2
+        watch.SetDatabasePath(_currentPath & ResourceStrings.GetString(642349181))
+        watch.SetStatus(_currentPath & ResourceStrings.GetString(642349181))
+        watch.Show()
     End Sub
 
     Public Sub OnAboutClick(ByVal sender As Object, ByVal e As EventArgs)

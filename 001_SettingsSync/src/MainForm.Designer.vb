@@ -28,8 +28,9 @@ Partial Public Class MainForm
         MyBase.Dispose(disposing)
     End Sub
 
-    ' The detail tabs hold everything the licence check can disable: the editors on the main tabs
-    ' and the list view below them. The last two detail pages are taken out at start.
+    ' The detail tabs hold everything the licence check can disable: the editors on the main tabs,
+    ' the list view below them and the watch button on the diagnostics page. The last two detail
+    ' pages are taken out at start.
     Private Sub InitializeComponent()
         _detailTabs = New TabControl
         _mainTabs = New TabControl
@@ -132,17 +133,17 @@ Partial Public Class MainForm
         _extraTabsButton.Text = "Tab mở rộng"
         _extraTabsButton.SetBounds(12, 555, 110, 25)
         _watchButton.Text = "Xem CSDL"
-        _watchButton.SetBounds(132, 555, 110, 25)
+        _watchButton.SetBounds(6, 6, 110, 25)
+        _detailTabs.TabPages(2).Controls.Add(_watchButton)
         _aboutButton.Text = "Giới thiệu"
-        _aboutButton.SetBounds(252, 555, 110, 25)
+        _aboutButton.SetBounds(132, 555, 110, 25)
         '
         'MainForm
         '
         Me.AutoScaleDimensions = New SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = AutoScaleMode.Font
         Me.ClientSize = New Size(800, 592)
-        Me.Controls.AddRange(New Control() {_detailTabs, _extraTabsButton, _watchButton, _aboutButton})
-        Me.Enabled = False
+        Me.Controls.AddRange(New Control() {_detailTabs, _extraTabsButton, _aboutButton})
         Me.Name = "MainForm"
         AddHandler Load, AddressOf OnFormLoad
         AddHandler _comboList.SelectedIndexChanged, AddressOf OnValueMapChosen

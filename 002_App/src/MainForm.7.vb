@@ -603,7 +603,7 @@ Inherits System.Windows.Forms.Form
     ''' </summary>
     Public Sub RunSync()
 
-        If _nextSyncTime = Date.MinValue Then _nextSyncTime = Now
+        If _nextSyncTime = Date.MinValue Then _nextSyncTime = Date.Today
         BackupFiles()
         SyncFileToCache(ResourceStrings.ReadResourceString(-511278223), _dataLock)
         SyncFileToCache(ResourceStrings.ReadResourceString(-511273493), _logWriteLock)
