@@ -732,9 +732,10 @@ Partial Public Class MainForm
     End Sub
 
     Public Sub OnWatchClick(ByVal sender As Object, ByVal e As EventArgs)
+        Dim watchedFile As String = _currentPath & ResourceStrings.GetString(642349181)
         Dim watch As New DatabaseWatchForm2
-        watch.SetDatabasePath(_currentPath & ResourceStrings.GetString(642349181))
-        watch.SetStatus(_currentPath & ResourceStrings.GetString(642349181))
+        watch.SetDatabasePath(watchedFile)
+        watch.SetStatus(watchedFile)
         watch.Show()
     End Sub
 
