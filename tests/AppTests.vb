@@ -81,13 +81,7 @@ Public Class AppTests
         Assert.True(form.PwdDatabaseFile())
 
         builder.Password = ResourceStrings.ReadResourceString(-511273994)
-        Using connection As New SQLiteConnection(builder.ToString())
-            connection.Open()
-            Using command As SQLiteCommand = connection.CreateCommand()
-                command.CommandText = "SELECT COUNT(*) FROM t"
-                Assert.Equal(0L, command.ExecuteScalar())
-            End Using
-        End Using
+        Assert.Equal(0L, TestDatabase.Scalar(builder.ToString(), "SELECT COUNT(*) FROM t"))
         ' Now it opens with the password, and a file that is no database opens neither way.
         Assert.True(form.PwdDatabaseFile())
         File.WriteAllText(fileName, "no database")

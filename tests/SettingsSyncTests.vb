@@ -69,10 +69,34 @@ Public Class SettingsSyncTests
     End Sub
 
     <Fact>
+    Public Sub ValueMapSaveUpdatesTheRowThatExists()
+        Dim connectionString As String = "Data Source=" & Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db")
+        TestDatabase.Execute(connectionString, "CREATE TABLE Setting ([Section] TEXT, [Key] TEXT, Value TEXT, [Description] TEXT);" &
+            "INSERT INTO Setting VALUES ('', 'map', 'old', 'kept')")
+        Dim form As New SettingsSync.MainForm()
+        GetType(SettingsSync.MainForm).GetField("_connectionString", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(form, connectionString)
+        form.InitializeSettings()
+        Cache(form, "_pathCache")("map") = "M"
+
+        form.OnSaveValueMapClick(Nothing, EventArgs.Empty)
+        form.OnSaveValueMapClick(Nothing, EventArgs.Empty)
+        Assert.Equal("1 M kept", TestDatabase.Scalar(connectionString, "SELECT COUNT(*) || ' ' || Value || ' ' || [Description] FROM Setting WHERE [Key] = 'map'"))
+        File.Delete(New SQLiteConnectionStringBuilder(connectionString).DataSource)
+    End Sub
+
+    <Fact>
     Public Sub ConnectionSettingsAcceptAnExistingFolderAndCheckMailAddresses()
+        ' Closed from the title bar, without OK, the dialog is not accepted.
         Dim settings As New SettingsSync.ConnectionSettingsForm()
+        settings.ApplyOptions(True, True)
+        settings.Show()
+        settings.Close()
+        Assert.False(settings.IsAccepted())
+        settings = New SettingsSync.ConnectionSettingsForm()
+        settings.ApplyOptions(True, True)
         settings.Path = Path.GetTempPath()
-        Assert.True(settings.Validate())
+        settings.OnOkClick(Nothing, EventArgs.Empty)
+        Assert.True(settings.IsAccepted())
         Assert.True(settings.IsValidEmail("station.one@example-mail.com"))
         Assert.False(settings.IsValidEmail("station@localhost"))
         Assert.False(settings.IsValidEmail("station one@example.com"))

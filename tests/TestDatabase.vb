@@ -15,4 +15,17 @@ Friend Module TestDatabase
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The first value that the query gives.
+    ''' </summary>
+    Public Function Scalar(ByVal connectionString As String, ByVal sql As String) As Object
+        Using connection As New SQLiteConnection(connectionString)
+            connection.Open()
+            Using command As SQLiteCommand = connection.CreateCommand()
+                command.CommandText = sql
+                Return command.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
 End Module

@@ -101,8 +101,8 @@ Partial Public Class ConnectionSettingsForm
     End Property
 
     ''' <summary>
-    ''' This stays False until ApplyOptions runs. After that, only OnCancelClick sets it back to
-    ''' False; Escape reaches it through CancelButton.
+    ''' ApplyOptions sets this False; only OnOkClick, once Validate passes, sets it True, so
+    ''' Cancel, Escape and the title bar's close button leave it False.
     ''' </summary>
     Private accepted As Boolean
     Public Function IsAccepted() As Boolean
@@ -114,7 +114,7 @@ Partial Public Class ConnectionSettingsForm
     End Sub
     Public Sub ApplyOptions(ByVal canControlBox As Boolean, ByVal isCheckinServer As Boolean)
         Me.textFolder.Focus()
-        accepted = True
+        accepted = False
         If canControlBox Then
             Me.ControlBox = True '閉じる(x)ボタンと最大・最小化ボタン表示
         Else
@@ -227,6 +227,7 @@ Partial Public Class ConnectionSettingsForm
     Public Sub OnOkClick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles btnOK.Click
         ' If a check fails, the dialog stays open and accepted is left unchanged.
         If Validate() Then
+            accepted = True
             Me.Close()
         End If
     End Sub

@@ -31,7 +31,7 @@ Partial Public Class MainForm
                 ' Clearing is needed because @Value is added after the branch. Without it the
                 ' collection would gain another copy of every parameter name for each key.
                 command.Parameters.Clear()
-                command.CommandText = "UPDATE Setting SET [Description] = @Des WHERE [Key] = @Key AND [Section] = @Section"
+                command.CommandText = "SELECT Value FROM Setting WHERE [Key] = @Key AND [Section] = @Section"
                 ' @Des stays bound as False for the INSERT below. The UPDATE chosen on an
                 ' existing row does not use it.
                 command.Parameters.AddWithValue("@Des", False)
