@@ -28,7 +28,7 @@ Public Class AppTests
     End Sub
 
     <Fact>
-    Public Sub LogEntryFormCancelUnconfirmsOnlyInCreateMode()
+    Public Sub LogEntryFormCancelUnconfirmsInBothModes()
         Dim create As New App.LogEntryForm()
         create.SetMode(True, String.Empty, Path.GetTempPath())
         create.Controls("txt_Name").Text = "name"
@@ -41,7 +41,7 @@ Public Class AppTests
         Assert.Equal("name", update.Controls("txt_Name").Text)
         Assert.False(update.Controls("txt_Name").Enabled)
         update.OnCancelClick(update, EventArgs.Empty)
-        Assert.True(update.IsConfirmed())
+        Assert.False(update.IsConfirmed())
     End Sub
 
     <Fact>
@@ -65,6 +65,24 @@ Public Class AppTests
                                                    ResourceStrings.ReadResourceString(-511273015), ResourceStrings.ReadResourceString(-511273023)})
         ' 90061 seconds are 1 day, 1 hour, 1 minute and 1 second.
         Assert.Equal("1 1 1 1", form.FormatTimeTemplate(template, 90061))
+    End Sub
+
+    <Fact>
+    Public Sub FailedQueriesLeaveNoLockHeld()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".db")
+        Dim form As New App.MainForm()
+        GetType(App.MainForm).GetField("_connectionString", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(form, "Data Source=" & fileName)
+        ' Log level 0 keeps the errors out of the log database.
+        Dim settings = CType(GetType(App.MainForm).GetField("_settingsCache", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(form), Dictionary(Of String, String))
+        settings(ResourceStrings.ReadResourceString(-511273508)) = "0"
+        Dim dataLock = CType(GetType(App.MainForm).GetField("_dataLock", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).GetValue(Nothing), Threading.ReaderWriterLock)
+
+        ' The placeholder query texts are no SQL, so each query fails.
+        Assert.Throws(Of ApplicationException)(Function() form.LookupValue("group", "section", "key"))
+        Assert.False(dataLock.IsReaderLockHeld)
+        form.LoadGrid()
+        Assert.False(dataLock.IsReaderLockHeld)
+        File.Delete(fileName)
     End Sub
 
     <Fact>

@@ -48,7 +48,9 @@ Partial Public Class LogEntryForm
             Try
                 cmd.ExecuteNonQuery()
             Catch ex
-                ' A failure is only reported, and the method carries on to the next statement.
+                ' A failure is reported and unconfirms the form, and the method carries on to the
+                ' next statement.
+                mOKClicked = False
                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "&H42454644454641554C54")
             End Try
         Else
@@ -64,6 +66,7 @@ Partial Public Class LogEntryForm
         Try
             cmd.ExecuteNonQuery()
         Catch ex
+            mOKClicked = False
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "&H42454644454641554C54")
         End Try
 
@@ -75,6 +78,7 @@ Partial Public Class LogEntryForm
         Try
             cmd.ExecuteNonQuery()
         Catch ex
+            mOKClicked = False
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "&H42454644454641554C54")
         End Try
 
@@ -87,8 +91,8 @@ Partial Public Class LogEntryForm
 
 #Region " Public Member Functions "
     ''' <summary>
-    ''' False until SetMode is called, then True. Only a Cancel click in create mode sets it back to
-    ''' False; in update mode it stays True.
+    ''' False until SetMode is called, then True. A Cancel click or a failed save statement sets it
+    ''' back to False; Save sets it True before it saves.
     ''' </summary>
     Public Function IsConfirmed() As Boolean
         ' return prop.
@@ -170,6 +174,7 @@ Partial Public Class LogEntryForm
         If txt_Name.Text <> String.Empty And _
             Directory.Exists(txt_Path.Text) = True Then
             ' save record
+            mOKClicked = True
             SaveEntry()
 
             ' close the form incase args are good.
@@ -204,10 +209,7 @@ Partial Public Class LogEntryForm
 
     Public Sub OnCancelClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' set that the user clicked the cancel button.
-        If mCreateMode = True Then
-            ' Only create mode records a cancel, so in update mode IsConfirmed still reports True.
-            mOKClicked = False
-        End If
+        mOKClicked = False
         ' Close raises FormClosing, which may ask for confirmation in create mode.
         Me.Close()
     End Sub

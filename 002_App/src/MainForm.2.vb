@@ -232,11 +232,11 @@ Partial Public Class MainForm
                                                 Catch ex As SQLite.SQLiteException
                                                     Me.WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511268327) & ex.Message, True)
                                                     Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511268302) & ex.Message)
-                                                End Try
-
-                                                Try
-                                                    _dataLock.ReleaseWriterLock()
-                                                Catch ex As Exception
+                                                Finally
+                                                    Try
+                                                        _dataLock.ReleaseWriterLock()
+                                                    Catch ex As Exception
+                                                    End Try
                                                 End Try
                                             End If
                                         End If
@@ -283,11 +283,11 @@ Partial Public Class MainForm
                                     Catch ex As SQLite.SQLiteException
                                         Me.WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511269561) & ex.Message, True)
                                         Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511269518) & ex.Message)
-                                    End Try
-
-                                    Try
-                                        _dataLock.ReleaseWriterLock()
-                                    Catch ex As Exception
+                                    Finally
+                                        Try
+                                            _dataLock.ReleaseWriterLock()
+                                        Catch ex As Exception
+                                        End Try
                                     End Try
                                 End If
 
@@ -1358,14 +1358,14 @@ Partial Public Class MainForm
                                         If Not fileReader Is Nothing Then
                                             fileReader.Close()
                                         End If
-                                    End Try
-
-                                    ' ReleaseWriterLock throws when the lock is not held; that
-                                    ' error is ignored so it cannot change the result.
-                                    Try
-                                        'Release the lock
-                                        _dataLock.ReleaseWriterLock()
-                                    Catch ex As Exception
+                                    Finally
+                                        ' ReleaseWriterLock throws when the lock is not held; that
+                                        ' error is ignored so it cannot change the result.
+                                        Try
+                                            'Release the lock
+                                            _dataLock.ReleaseWriterLock()
+                                        Catch ex As Exception
+                                        End Try
                                     End Try
                                 End If
                             End If

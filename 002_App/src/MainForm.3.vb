@@ -87,10 +87,11 @@ Partial Public Class MainForm
                         Catch ae As ApplicationException
                         Catch we As UnauthorizedAccessException
                             MsgBox(ResourceStrings.ReadResourceString(-511263934), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
-                        End Try
-                        Try
-                            fileLock.ReleaseWriterLock()
-                        Catch
+                        Finally
+                            Try
+                                fileLock.ReleaseWriterLock()
+                            Catch
+                            End Try
                         End Try
                     End If
                     ' Staged replacement in the target folder: remove a stale temporary copy,
@@ -193,10 +194,11 @@ Partial Public Class MainForm
                             Catch ex As SQLiteException
                                 WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511265441) & ex.Message, True)
                                 Throw New ApplicationException(ResourceStrings.ReadResourceString(-511265512) & ex.Message)
-                            End Try
-                            Try
-                                _dataLock.ReleaseReaderLock()
-                            Catch
+                            Finally
+                                Try
+                                    _dataLock.ReleaseReaderLock()
+                                Catch
+                                End Try
                             End Try
                         End If
                         command.Dispose()
@@ -236,10 +238,11 @@ Partial Public Class MainForm
                                 Catch ex As SQLiteException
                                     WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), (ResourceStrings.ReadResourceString(-511265767) & ex.Message), True)
                                     Throw New ApplicationException((ResourceStrings.ReadResourceString(-511264830) & ex.Message))
-                                End Try
-                                Try
-                                    _dataLock.ReleaseReaderLock()
-                                Catch
+                                Finally
+                                    Try
+                                        _dataLock.ReleaseReaderLock()
+                                    Catch
+                                    End Try
                                 End Try
                             End If
                             command.Dispose()
@@ -276,10 +279,11 @@ Partial Public Class MainForm
                         Catch ex As SQLiteException
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), (ResourceStrings.ReadResourceString(-511264998) & ex.Message), True)
                             Throw New ApplicationException((ResourceStrings.ReadResourceString(-511265073) & ex.Message))
-                        End Try
-                        Try
-                            _dataLock.ReleaseReaderLock()
-                        Catch
+                        Finally
+                            Try
+                                _dataLock.ReleaseReaderLock()
+                            Catch
+                            End Try
                         End Try
                     End If
                     command.Dispose()
@@ -360,10 +364,10 @@ Partial Public Class MainForm
                     Finally
                         command.Dispose()
                         connection.Close()
-                    End Try
-                    Try
-                        _logWriteLock.ReleaseWriterLock()
-                    Catch
+                        Try
+                            _logWriteLock.ReleaseWriterLock()
+                        Catch
+                        End Try
                     End Try
                 End If
             End If
@@ -424,10 +428,10 @@ Partial Public Class MainForm
                 Finally
                     command.Dispose()
                     connection.Close()
-                End Try
-                Try
-                    _dataLock.ReleaseWriterLock()
-                Catch
+                    Try
+                        _dataLock.ReleaseWriterLock()
+                    Catch
+                    End Try
                 End Try
             End If
         Catch

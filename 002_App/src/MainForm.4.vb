@@ -269,7 +269,6 @@ Partial Public Class MainForm
                                 ' exported becomes True only here, so if every section totals zero
                                 ' seconds the result stays False.
                                 exported = True
-                                breakSection = False
                             End If
 
                             ' The row that closed the old section becomes the first row of the new
@@ -281,6 +280,7 @@ Partial Public Class MainForm
                             line = String.Empty
                             details = String.Empty
                             duration = 0
+                            breakSection = False
                             sectionStart = rowStart
                             sectionDay = DateTime.ParseExact(sectionStart.Day.ToString(ResourceStrings.ReadResourceString(-511273979)) & ResourceStrings.ReadResourceString(-511259377) & sectionStart.Month.ToString(ResourceStrings.ReadResourceString(-511273979)) & ResourceStrings.ReadResourceString(-511259377) & sectionStart.Year.ToString(ResourceStrings.ReadResourceString(-511259385)), ResourceStrings.ReadResourceString(-511268401), Nothing)
                             For index = 5 To reader.FieldCount
@@ -403,11 +403,10 @@ Partial Public Class MainForm
                     command.Dispose()
                     connection.Close()
                 End If
-            End Try
-
-            Try
-                _dataLock.ReleaseReaderLock()
-            Catch ex As Exception
+                Try
+                    _dataLock.ReleaseReaderLock()
+                Catch ex As Exception
+                End Try
             End Try
         End If
 

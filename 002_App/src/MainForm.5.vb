@@ -259,13 +259,13 @@ Partial Public Class MainForm
         Catch ex As InvalidOperationException
           Throw New ApplicationException(ResourceStrings.ReadResourceString(-511259992))
         Finally
-          reader.Close()
-        End Try
-        ' The lock is released in its own Try so that a failed release cannot skip the grid update
-        ' below.
-        Try
-          _dataLock.ReleaseReaderLock()
-        Catch ex As Exception
+          If reader IsNot Nothing Then reader.Close()
+          ' The lock is released in its own Try so that a failed release cannot skip the grid update
+          ' below.
+          Try
+            _dataLock.ReleaseReaderLock()
+          Catch ex As Exception
+          End Try
         End Try
       End If
       command.Dispose()
@@ -346,10 +346,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseReaderLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseReaderLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     LookupValue = value
@@ -423,10 +423,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseReaderLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseReaderLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     FetchSetting = value
@@ -486,10 +486,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseWriterLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseWriterLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     SaveSetting = result
@@ -555,10 +555,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseReaderLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseReaderLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     ReadSetting = value
@@ -607,10 +607,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseReaderLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseReaderLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     Return result
@@ -662,10 +662,10 @@ Partial Public Class MainForm
       Finally
         command.Dispose()
         connection.Close()
-      End Try
-      Try
-        _dataLock.ReleaseReaderLock()
-      Catch ex As Exception
+        Try
+          _dataLock.ReleaseReaderLock()
+        Catch ex As Exception
+        End Try
       End Try
     End If
     For part As Integer = 0 To 4

@@ -505,19 +505,23 @@ Partial Public Class MainForm
 
 
                             Catch ex As System.ApplicationException
+                                If ErrorStatus = 0 Then
+                                    ErrorStatus = 10
+                                End If
                             Catch ex As System.UnauthorizedAccessException
                                 MsgBox(ResourceStrings.ReadResourceString(-511266901),
                                MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
-                            End Try
-                            'release lock
-                            Try
-                                ' An ApplicationException from the steps above has already been
-                                ' logged where it was raised and is dropped. The status keeps its
-                                ' value so far, and no open transaction is committed. The lock is
-                                ' released in its own Try so that a failure to release cannot
-                                ' replace that outcome.
-                                _dataLock.ReleaseWriterLock()
-                            Catch ex As System.Exception
+                            Finally
+                                'release lock
+                                Try
+                                    ' An ApplicationException from the steps above has already been
+                                    ' logged where it was raised; a still-zero status becomes 10, and
+                                    ' no open transaction is committed. The lock is released in its
+                                    ' own Try so that a failure to release cannot replace that
+                                    ' outcome.
+                                    _dataLock.ReleaseWriterLock()
+                                Catch ex As System.Exception
+                                End Try
                             End Try
                         End If
 
@@ -669,12 +673,12 @@ Partial Public Class MainForm
             Finally
                 command.Dispose()
                 ts.Close()
-            End Try
-            Try
-                ' The release is wrapped so that a release failure does not change the result.
-                _dataLock.ReleaseReaderLock()
-            Catch ex As Exception
+                Try
+                    ' The release is wrapped so that a release failure does not change the result.
+                    _dataLock.ReleaseReaderLock()
+                Catch ex As Exception
 
+                End Try
             End Try
 
         End If
@@ -737,11 +741,12 @@ Partial Public Class MainForm
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511255654) & ex.Message, True)
 
                             Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511255631) & ex.Message)
-                        End Try
-                        Try
-                            _dataLock.ReleaseReaderLock()
-                        Catch ex As Exception
+                        Finally
+                            Try
+                                _dataLock.ReleaseReaderLock()
+                            Catch ex As Exception
 
+                            End Try
                         End Try
 
                     End If
@@ -782,11 +787,12 @@ Partial Public Class MainForm
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511255815) & ex.Message, True)
 
                             Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511255914) & ex.Message)
-                        End Try
-                        Try
-                            _dataLock.ReleaseReaderLock()
-                        Catch ex As Exception
+                        Finally
+                            Try
+                                _dataLock.ReleaseReaderLock()
+                            Catch ex As Exception
 
+                            End Try
                         End Try
                     End If
 

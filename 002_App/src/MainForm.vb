@@ -244,10 +244,11 @@ Partial Public Class MainForm
                         '*Log and exit this function
                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511271891) & ex.Message)
                         Throw New ApplicationException(ResourceStrings.ReadResourceString(-511270976) & ex.Message)
-                    End Try
-                    Try
-                        _dataLock.ReleaseWriterLock()
-                    Catch ex As Exception
+                    Finally
+                        Try
+                            _dataLock.ReleaseWriterLock()
+                        Catch ex As Exception
+                        End Try
                     End Try
                 End If
 
@@ -277,10 +278,11 @@ Partial Public Class MainForm
                         '*Log and exit this function
                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511271073) & ex.Message)
                         Throw New ApplicationException(ResourceStrings.ReadResourceString(-511271050) & ex.Message)
-                    End Try
-                    Try
-                        _dataLock.ReleaseWriterLock()
-                    Catch ex As Exception
+                    Finally
+                        Try
+                            _dataLock.ReleaseWriterLock()
+                        Catch ex As Exception
+                        End Try
                     End Try
                 End If
                 '#################################################################
@@ -309,10 +311,11 @@ Partial Public Class MainForm
                         '*Log and exit this function
                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511271176) & ex.Message)
                         Throw New ApplicationException(ResourceStrings.ReadResourceString(-511271277) & ex.Message)
-                    End Try
-                    Try
-                        _dataLock.ReleaseWriterLock()
-                    Catch ex As Exception
+                    Finally
+                        Try
+                            _dataLock.ReleaseWriterLock()
+                        Catch ex As Exception
+                        End Try
                     End Try
                 End If
 
@@ -515,7 +518,7 @@ Partial Public Class MainForm
             End If
 
         Catch ex As UnauthorizedAccessException
-            ' result keeps its current value here; only the general Catch below sets it to False.
+            result = False
             MsgBox(ResourceStrings.ReadResourceString(-511272057), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
 
         Catch
@@ -760,10 +763,11 @@ Partial Public Class MainForm
 
                     Catch ex As System.Data.SQLite.SQLiteException
                         MsgBox(ResourceStrings.ReadResourceString(-511273864) & ex.Message, MsgBoxStyle.OkOnly, ResourceStrings.ReadResourceString(-511276309))
-                    End Try
-                    Try
-                        _logWriteLock.ReleaseWriterLock()
-                    Catch ex As Exception
+                    Finally
+                        Try
+                            _logWriteLock.ReleaseWriterLock()
+                        Catch ex As Exception
+                        End Try
                     End Try
                 End If
                 '*Cleanup this try structure
