@@ -248,7 +248,8 @@ Public Class UpdaterForm
 
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, StringTable.A(-1771464326))
+            Me.WriteLogEntry(ex.Message)
         End Try
     End Sub
 
@@ -417,7 +418,9 @@ Public Class UpdaterForm
             Process.Start(Me.progpath & StringTable.A(-1771463790), StringTable.A(-1771466632))
 
         Catch ex As Exception
-
+            If conn IsNot Nothing Then conn.Close()
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, StringTable.A(-1771464326))
+            Me.WriteLogEntry(ex.Message)
         End Try
     End Sub
 
@@ -451,9 +454,11 @@ Public Class UpdaterForm
             Select Case Me.command
                 Case StringTable.A(-1771466737)
                     Me.WaitForProcessExit(StringTable.A(-1771466737))
+                    If Not Me.Visible Then Exit Sub
                     Me.InstallUpdate()
                 Case StringTable.A(-1771466735)
                     Me.WaitForProcessExit(StringTable.A(-1771466735))
+                    If Not Me.Visible Then Exit Sub
                     Me.RunUpdate()
                 Case Else
                     Me.Lblstatus.Text = StringTable.A(-1771466716)
