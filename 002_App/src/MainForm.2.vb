@@ -340,6 +340,7 @@ Partial Public Class MainForm
                                     _dataLock.AcquireWriterLock(_writeTimeout)
                                     lockTaken = True
                                 Catch ex As Exception
+                                    fileReader.Close()
                                     Throw New AppException(ResourceStrings.ReadResourceString(-511269870))
                                 End Try
 
@@ -811,7 +812,11 @@ Partial Public Class MainForm
                                                         If Mid(columnSpec(1)(index), 1, 1) = ResourceStrings.ReadResourceString(-511276764) Then
                                                             If hasScripts Then
                                                                 Try
-                                                                    result = compiler.Call(columnSpec(0)(index), String.Empty)
+                                                                    If Strings.Right(columnSpec(0)(index), 7) = ResourceStrings.ReadResourceString(-511268611) Then
+                                                                        result = compiler.Call(Mid(columnSpec(0)(index), 1, Len(columnSpec(0)(index)) - 7), String.Empty)
+                                                                    Else
+                                                                        result = compiler.Call(columnSpec(0)(index), String.Empty)
+                                                                    End If
                                                                     value = CStr(result)
                                                                     hasValue = True
                                                                 Catch ex As Exception
@@ -874,7 +879,7 @@ Partial Public Class MainForm
                                                                         endPos = InStr(startPos + 1, recordText, columnSpec(2)(index))
 
                                                                         If endPos > 0 Then
-                                                                            value = Mid(recordText, startPos + 1, endPos - startPos)
+                                                                            value = Mid(recordText, startPos + 1, endPos - startPos - 1)
                                                                             hasValue = True
                                                                         End If
                                                                     End If
@@ -1041,6 +1046,7 @@ Partial Public Class MainForm
                                             End Try
 
                                             Me.WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511270821) & lastCount.ToString() & ResourceStrings.ReadResourceString(-511270864), True)
+                                            success = False
                                         Else
                                             ' The third restriction holds the same table name
                                             ' text that the earlier schema scan compared with
@@ -1313,6 +1319,7 @@ Partial Public Class MainForm
                                                 ' committed together; a failure before this point
                                                 ' rolls all of them back in the handler below.
                                                 transaction.Commit()
+                                                transaction = Nothing
                                                 My.Forms.SplashForm.Close()
                                                 Me.EnableControls()
                                                 Application.DoEvents()
@@ -1343,17 +1350,19 @@ Partial Public Class MainForm
                                         command.Dispose()
                                         connection.Close()
                                     Catch ex As Exception
-                                        ' This handler does not rethrow, so the writer lock
-                                        ' below is still released after any failure inside the
-                                        ' locked block. The progress form and controls are
-                                        ' restored only when a transaction had begun.
+                                        ' This handler does not rethrow; the writer lock is
+                                        ' released below. A transaction not yet committed is
+                                        ' rolled back and the import fails; the progress form
+                                        ' and controls are restored in every case.
                                         If Not transaction Is Nothing Then
                                             transaction.Rollback()
-
-                                            My.Forms.SplashForm.Close()
-                                            Me.EnableControls()
-                                            Application.DoEvents()
+                                            success = False
                                         End If
+
+                                        My.Forms.SplashForm.Close()
+                                        Me.EnableControls()
+                                        Application.DoEvents()
+                                        connection.Close()
 
                                         If Not fileReader Is Nothing Then
                                             fileReader.Close()

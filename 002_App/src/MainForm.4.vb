@@ -123,6 +123,7 @@ Partial Public Class MainForm
             command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511259266), toDate)
         Catch ex As Exception
             ok = False
+            connection.Close()
         End Try
 
         If (ok) Then

@@ -319,6 +319,7 @@ Inherits System.Windows.Forms.Form
         Catch ex As Exception
             ' Every failure, including a lock timeout, collapses into zero affected rows.
             affectedRows = 0
+            connection.Close()
 
         End Try
 

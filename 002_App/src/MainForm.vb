@@ -363,9 +363,10 @@ Partial Public Class MainForm
                         If Now < lockedUntil Then
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511271366), True)
                             MsgBox(ResourceStrings.ReadResourceString(-511271366), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272561))
-                            ' Closing the form does not leave this function; the remaining checks
-                            ' below still run.
+                            ' Closing the form does not leave this function, so Exit Function
+                            ' ends startup with a False result.
                             Me.Close()
+                            Exit Function
                         End If
                     End If
                 Catch ex As ApplicationException
@@ -735,6 +736,7 @@ Partial Public Class MainForm
                 Catch ex As Exception
                     ' This exception leaves WriteLogEntry, so any caller may receive it when the
                     ' log lock times out.
+                    sqlcon.Close()
                     Throw New AppException(ResourceStrings.ReadResourceString(-511273827))
                 End Try
                 If canWrite Then
