@@ -86,6 +86,7 @@ Partial Public Class MainForm
                             End If
                         Catch ae As ApplicationException
                         Catch we As UnauthorizedAccessException
+                            proceed = False
                             MsgBox(ResourceStrings.ReadResourceString(-511263934), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
                         Finally
                             Try
@@ -293,6 +294,7 @@ Partial Public Class MainForm
         Catch
             ' Any failure, including a lock timeout, returns an empty string rather than raising.
             result = String.Empty
+            connection.Close()
         End Try
         FindCachedValue = result
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511265031), True)
@@ -343,6 +345,7 @@ Partial Public Class MainForm
                     _logWriteLock.AcquireWriterLock(_writeTimeout)
                     locked = True
                 Catch e As Exception
+                    connection.Close()
                     Throw New AppException((ResourceStrings.ReadResourceString(-511264934)))
                 End Try
                 If locked Then
@@ -408,6 +411,7 @@ Partial Public Class MainForm
                 _dataLock.AcquireWriterLock(_writeTimeout)
                 locked = True
             Catch e As Exception
+                connection.Close()
                 Throw New AppException((ResourceStrings.ReadResourceString(-511266732)))
             End Try
             If locked Then

@@ -399,6 +399,7 @@ Partial Public Class MainForm
                 WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511259507) & ex.Message, True)
                 exported = False
             Finally
+                If writer IsNot Nothing Then writer.Close()
                 ' The connection is closed only when a command was created.
                 If (Not (command Is Nothing)) Then
                     command.Dispose()

@@ -142,6 +142,7 @@ Partial Public Class MainForm
     Catch ex As UnauthorizedAccessException
       MsgBox(ResourceStrings.ReadResourceString(-511266901), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
     Catch ex As Exception
+      WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ex.Message, True)
     End Try
     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511258921), True)
   End Sub
@@ -195,6 +196,7 @@ Partial Public Class MainForm
     Catch ex As UnauthorizedAccessException
       MsgBox(ResourceStrings.ReadResourceString(-511266901), MsgBoxStyle.Exclamation, ResourceStrings.ReadResourceString(-511272082))
     Catch ex As Exception
+      WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ex.Message, True)
     End Try
     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511260368), True)
   End Sub
@@ -290,6 +292,7 @@ Partial Public Class MainForm
         _dataGrid.Enabled = True
       End If
     Catch ex As Exception
+      connection.Close()
     End Try
     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511260081), True)
   End Sub
@@ -326,6 +329,7 @@ Partial Public Class MainForm
       _dataLock.AcquireReaderLock(_readTimeout)
       lockTaken = True
     Catch ex As Exception
+      connection.Close()
       Throw New AppException(ResourceStrings.ReadResourceString(-511261280))
     End Try
     If lockTaken Then
@@ -409,6 +413,7 @@ Partial Public Class MainForm
       _dataLock.AcquireReaderLock(_readTimeout)
       lockTaken = True
     Catch ex As Exception
+      connection.Close()
       Throw New AppException(ResourceStrings.ReadResourceString(-511261546))
     End Try
     If lockTaken Then
@@ -464,6 +469,7 @@ Partial Public Class MainForm
       _dataLock.AcquireWriterLock(_writeTimeout)
       lockTaken = True
     Catch ex As Exception
+      connection.Close()
       Throw New AppException(ResourceStrings.ReadResourceString(-511260848))
     End Try
     If lockTaken Then
@@ -525,6 +531,7 @@ Partial Public Class MainForm
       lockTaken = True
     Catch ex As Exception
       value = String.Empty
+      connection.Close()
     End Try
     If lockTaken Then
       Try
@@ -587,6 +594,7 @@ Partial Public Class MainForm
       _dataLock.AcquireReaderLock(_readTimeout)
       lockTaken = True
     Catch ex As Exception
+      connection.Close()
       Throw New AppException(ResourceStrings.ReadResourceString(-511261546))
     End Try
     If lockTaken Then
@@ -644,6 +652,7 @@ Partial Public Class MainForm
       _dataLock.AcquireReaderLock(_readTimeout)
       lockTaken = True
     Catch ex As Exception
+      connection.Close()
       Throw New AppException(ResourceStrings.ReadResourceString(-511261280))
     End Try
     If lockTaken Then

@@ -648,6 +648,7 @@ Partial Public Class MainForm
             _dataLock.AcquireReaderLock(_readTimeout)
             writerLock = True
         Catch ex As Exception
+            ts.Close()
             Throw New AppException(ResourceStrings.ReadResourceString(-511256202))
         End Try
 

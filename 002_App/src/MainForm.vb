@@ -946,9 +946,8 @@ Partial Public Class MainForm
         End If
         _settingsGroup.Top = groupTop
         _dataGrid.Top = gridTop
-        ' Uses the form height before the next line resizes it, so swapping these two lines
-        ' changes the grid height.
-        _dataGrid.Height = Me.Height - gridTop - 40
+        ' Sized from the new form height that the next line sets.
+        _dataGrid.Height = formHeight - gridTop - 40
         Me.Height = formHeight
 
         '*Log and exit this function
