@@ -124,7 +124,7 @@ Public Class SettingsSyncTests
             "INSERT INTO CheckIn VALUES ('Bob', 'Ray', '8', NULL, NULL, 0);" &
             "INSERT INTO CheckIn VALUES ('Cid', 'Fox', '9', NULL, NULL, 1);")
 
-        Using watch As New SettingsSync.DatabaseWatchForm2()
+        Using watch As New SettingsSync.DatabaseWatchForm()
             watch.SetDatabasePath(fileName)
             watch.LoadRows()
             Dim grid As DataGridView = CType(watch.Controls("CheckInDataGridView"), DataGridView)

@@ -4,7 +4,7 @@ Imports System.Data.SQLite
 Imports System.Timers
 
 
-Partial Public Class DatabaseWatchForm2
+Partial Public Class DatabaseWatchForm
     Inherits System.Windows.Forms.Form
 
     Private originalFileName As String

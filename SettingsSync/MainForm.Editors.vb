@@ -733,7 +733,7 @@ Partial Public Class MainForm
 
     Public Sub OnWatchClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim watchedFile As String = _currentPath & ResourceStrings.GetString(642349181)
-        Dim watch As New DatabaseWatchForm2
+        Dim watch As New DatabaseWatchForm
         watch.SetDatabasePath(watchedFile)
         watch.SetStatus(watchedFile)
         watch.Show()

@@ -1,4 +1,4 @@
-Partial Class DatabaseWatchForm2
+Partial Class DatabaseWatchForm
     Inherits System.Windows.Forms.Form
 
 #Region "Windows Form Designer generated code"
@@ -29,7 +29,7 @@ Partial Class DatabaseWatchForm2
     End Sub
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DatabaseWatchForm2))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DatabaseWatchForm))
         Me.FileTextBox = New System.Windows.Forms.TextBox()
         Me.FileLabel = New System.Windows.Forms.Label()
         Me.OKButton = New System.Windows.Forms.Button()
@@ -174,7 +174,7 @@ Partial Class DatabaseWatchForm2
         Me.InitProgressBar.Size = New System.Drawing.Size(391, 23)
         Me.InitProgressBar.TabIndex = 9
         '
-        'DatabaseWatchForm2
+        'DatabaseWatchForm
         '
         Me.AcceptButton = Me.OKButton
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
