@@ -17,7 +17,7 @@ Partial Class AboutForm
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(AboutForm))
         Me.Logo = New System.Windows.Forms.PictureBox()
-        Me.ProductName = New System.Windows.Forms.Label()
+        Me.ProductNameLabel = New System.Windows.Forms.Label()
         Me.VersionLabel = New System.Windows.Forms.Label()
         Me.ErrorLabel = New System.Windows.Forms.Label()
         Me.OKButton = New System.Windows.Forms.Button()
@@ -34,14 +34,14 @@ Partial Class AboutForm
         Me.Logo.TabIndex = 0
         Me.Logo.TabStop = False
         '
-        'ProductName
+        'ProductNameLabel
         '
-        Me.ProductName.Location = New System.Drawing.Point(8, 104)
-        Me.ProductName.Name = "ProductName"
-        Me.ProductName.Size = New System.Drawing.Size(202, 23)
-        Me.ProductName.TabIndex = 1
-        Me.ProductName.Text = "Check In/Out Manager"
-        Me.ProductName.TextAlign = System.Drawing.ContentAlignment.TopCenter
+        Me.ProductNameLabel.Location = New System.Drawing.Point(8, 104)
+        Me.ProductNameLabel.Name = "ProductNameLabel"
+        Me.ProductNameLabel.Size = New System.Drawing.Size(202, 23)
+        Me.ProductNameLabel.TabIndex = 1
+        Me.ProductNameLabel.Text = "Check In/Out Manager"
+        Me.ProductNameLabel.TextAlign = System.Drawing.ContentAlignment.TopCenter
         '
         'VersionLabel
         '
@@ -91,7 +91,7 @@ Partial Class AboutForm
         Me.Controls.Add(Me.OKButton)
         Me.Controls.Add(Me.ErrorLabel)
         Me.Controls.Add(Me.VersionLabel)
-        Me.Controls.Add(Me.ProductName)
+        Me.Controls.Add(Me.ProductNameLabel)
         Me.Controls.Add(Me.Logo)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
@@ -107,7 +107,7 @@ Partial Class AboutForm
     End Sub
 
     Private Logo As System.Windows.Forms.PictureBox
-    Private ProductName As System.Windows.Forms.Label
+    Private ProductNameLabel As System.Windows.Forms.Label
     Private ErrorLabel As System.Windows.Forms.Label
     Private ErrorMessageLabel As System.Windows.Forms.Label
     Private VersionLabel As System.Windows.Forms.Label

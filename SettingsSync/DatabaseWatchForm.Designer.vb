@@ -9,9 +9,9 @@ Partial Class DatabaseWatchForm
     Private SurveyCompleted As System.Windows.Forms.DataGridViewTextBoxColumn
     Private CheckoutTime As System.Windows.Forms.DataGridViewTextBoxColumn
     Private Approved As System.Windows.Forms.DataGridViewCheckBoxColumn
-    Private PartcipantNum As System.Windows.Forms.DataGridViewTextBoxColumn
-    Private snFirstName As System.Windows.Forms.DataGridViewTextBoxColumn
-    Private fnLastName As System.Windows.Forms.DataGridViewTextBoxColumn
+    Private ParticipantNum As System.Windows.Forms.DataGridViewTextBoxColumn
+    Private SecondName As System.Windows.Forms.DataGridViewTextBoxColumn
+    Private FirstName As System.Windows.Forms.DataGridViewTextBoxColumn
     Private AutoRefreshCheckbox As System.Windows.Forms.CheckBox
     Private RunAsAdminCheckBox As System.Windows.Forms.CheckBox
     Private CheckInDataGridView As System.Windows.Forms.DataGridView
@@ -34,9 +34,9 @@ Partial Class DatabaseWatchForm
         Me.FileLabel = New System.Windows.Forms.Label()
         Me.OKButton = New System.Windows.Forms.Button()
         Me.CheckInDataGridView = New System.Windows.Forms.DataGridView()
-        Me.fnLastName = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.snFirstName = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.PartcipantNum = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.FirstName = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.SecondName = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.ParticipantNum = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.Approved = New System.Windows.Forms.DataGridViewCheckBoxColumn()
         Me.CheckoutTime = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.SurveyCompleted = New System.Windows.Forms.DataGridViewTextBoxColumn()
@@ -83,7 +83,7 @@ Partial Class DatabaseWatchForm
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.CheckInDataGridView.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.CheckInDataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.fnLastName, Me.snFirstName, Me.PartcipantNum, Me.Approved, Me.CheckoutTime, Me.SurveyCompleted})
+        Me.CheckInDataGridView.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.FirstName, Me.SecondName, Me.ParticipantNum, Me.Approved, Me.CheckoutTime, Me.SurveyCompleted})
         Me.CheckInDataGridView.Location = New System.Drawing.Point(12, 68)
         Me.CheckInDataGridView.MultiSelect = False
         Me.CheckInDataGridView.Name = "CheckInDataGridView"
@@ -91,28 +91,28 @@ Partial Class DatabaseWatchForm
         Me.CheckInDataGridView.Size = New System.Drawing.Size(675, 262)
         Me.CheckInDataGridView.TabIndex = 6
         '
-        'fnLastName
+        'FirstName
         '
-        Me.fnLastName.DataPropertyName = "FirstName"
-        Me.fnLastName.HeaderText = "FirstName"
-        Me.fnLastName.Name = "fnLastName"
-        Me.fnLastName.ReadOnly = True
+        Me.FirstName.DataPropertyName = "FirstName"
+        Me.FirstName.HeaderText = "FirstName"
+        Me.FirstName.Name = "FirstName"
+        Me.FirstName.ReadOnly = True
         '
-        'snFirstName
+        'SecondName
         '
-        Me.snFirstName.DataPropertyName = "SecondName"
-        Me.snFirstName.HeaderText = "SecondName"
-        Me.snFirstName.Name = "snFirstName"
-        Me.snFirstName.ReadOnly = True
-        Me.snFirstName.Width = 120
+        Me.SecondName.DataPropertyName = "SecondName"
+        Me.SecondName.HeaderText = "SecondName"
+        Me.SecondName.Name = "SecondName"
+        Me.SecondName.ReadOnly = True
+        Me.SecondName.Width = 120
         '
-        'PartcipantNum
+        'ParticipantNum
         '
-        Me.PartcipantNum.DataPropertyName = "ParticipantNum"
-        Me.PartcipantNum.HeaderText = "ParticipantNum"
-        Me.PartcipantNum.Name = "PartcipantNum"
-        Me.PartcipantNum.ReadOnly = True
-        Me.PartcipantNum.Width = 120
+        Me.ParticipantNum.DataPropertyName = "ParticipantNum"
+        Me.ParticipantNum.HeaderText = "ParticipantNum"
+        Me.ParticipantNum.Name = "ParticipantNum"
+        Me.ParticipantNum.ReadOnly = True
+        Me.ParticipantNum.Width = 120
         '
         'Approved
         '

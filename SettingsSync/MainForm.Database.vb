@@ -152,7 +152,7 @@ Partial Public Class MainForm
             command.Parameters.AddWithValue(ResourceStrings.A(642343423), True)
             command.Parameters.AddWithValue(ResourceStrings.A(642343070), String.Empty)
             command.Parameters.AddWithValue(ResourceStrings.A(642343238), ResourceStrings.A(642344038))
-            command.Parameters.AddWithValue(ResourceStrings.A(642343052), _currentCode)
+            command.Parameters.AddWithValue(ResourceStrings.A(642343052), _password)
             command.ExecuteNonQuery()
         Catch ex As SQLiteException
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, ResourceStrings.A(642341798))
@@ -291,7 +291,7 @@ Partial Public Class MainForm
         MsgBox(ResourceStrings.A(642326081) & expiry.ToString(ResourceStrings.A(642343570)) & ResourceStrings.A(642341921), MsgBoxStyle.Exclamation, ResourceStrings.A(642326238))
 
         ' Runs after the connection is closed, so the import does not share this connection.
-        Me.ImportFile(_baseName & ResourceStrings.A(642344048), True)
+        Me.ImportFile(_dataFolder & ResourceStrings.A(642344048), True)
 
     End Sub
 

@@ -236,9 +236,9 @@ Partial Public Class MainForm
         ' Returns every problem found, joined by CRLF. An empty string means the grid passed.
         ' Accept, Deny and Reject rows are renamed in place, so the grid can change even when
         ' messages are returned.
-        Dim checkRuleNotSolve As Boolean = False
-        Dim checkRuleNotSolveIn As Boolean = False
-        Dim checkRuleNotSolveOut As Boolean = False
+        Dim hasRejectRule As Boolean = False
+        Dim hasAcceptRule As Boolean = False
+        Dim hasDenyRule As Boolean = False
         Dim msgError As String = String.Empty
         'Kiểm tra số lượng Rule
         If Me._columnsGrid.RowCount > 50 Then
@@ -281,9 +281,7 @@ Partial Public Class MainForm
                         Me._columnsGrid.Rows(i).Cells(0).Value = "Accept"
                         msgError = msgError & "- Tên Rule của hành động Accept là Accept."
                     End If
-                    ' checkRuleNotSolveIn marks an Accept row, checkRuleNotSolveOut a Deny
-                    ' row, checkRuleNotSolve a Reject row.
-                    checkRuleNotSolveIn = True
+                    hasAcceptRule = True
                 End If
 
                 If Me._columnsGrid.Rows(i).Cells(3).Value = "Deny" Then
@@ -294,7 +292,7 @@ Partial Public Class MainForm
                         Me._columnsGrid.Rows(i).Cells(0).Value = "Deny"
                         msgError = msgError & "- Tên Rule của hành động Deny là Deny."
                     End If
-                    checkRuleNotSolveOut = True
+                    hasDenyRule = True
                 End If
 
                 If Me._columnsGrid.Rows(i).Cells(3).Value = "Reject" Then
@@ -305,7 +303,7 @@ Partial Public Class MainForm
                         Me._columnsGrid.Rows(i).Cells(0).Value = "Reject"
                         msgError = msgError & "- Tên Rule của hành động Reject là Reject."
                     End If
-                    checkRuleNotSolve = True
+                    hasRejectRule = True
                 End If
 
                 Dim j As Integer
@@ -339,7 +337,7 @@ Partial Public Class MainForm
         Next
 
         ' At least one Accept row is required.
-        If checkRuleNotSolveIn = False Then
+        If hasAcceptRule = False Then
             If msgError <> String.Empty Then
                 msgError = msgError & vbCrLf
             End If
@@ -347,7 +345,7 @@ Partial Public Class MainForm
         End If
 
         ' At least one Deny or Reject row is required, and either one satisfies it.
-        If Not checkRuleNotSolveOut And Not checkRuleNotSolve Then
+        If Not hasDenyRule And Not hasRejectRule Then
             If msgError <> String.Empty Then
                 msgError = msgError & vbCrLf
             End If
@@ -548,11 +546,11 @@ Partial Public Class MainForm
     'Hàm ngăn chặn mở nhiều phần mềm
     Public Sub EnsureSingleInstance()
         Dim AppName As String = System.Diagnostics.Process.GetCurrentProcess.ProcessName
-        Dim OppenApp() As Process = System.Diagnostics.Process.GetProcessesByName(AppName)
+        Dim runningApps() As Process = System.Diagnostics.Process.GetProcessesByName(AppName)
 
         ' The list includes this process, so a count above 1 means another copy is running.
         ' Any process with the same name counts, whatever its path or user session.
-        If OppenApp.Length > 1 Then
+        If runningApps.Length > 1 Then
             MessageBox.Show("Bạn chỉ được mở 1 phần mềm tương ứng!", "Lỗi", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             ' Application.Exit asks the open forms to close and then returns, so code after
             ' this call still runs. Callers need this flag to stop before doing more work.
@@ -722,10 +720,10 @@ Partial Public Class MainForm
     ''' </summary>
     Public Sub OnExtraTabsClick(ByVal sender As Object, ByVal e As EventArgs)
         If _extraTabsVisible Then
-            _detailTabs.TabPages.Remove(_advancedTab2)
+            _detailTabs.TabPages.Remove(_advancedTab)
             _detailTabs.TabPages.Remove(_diagnosticsTab)
         Else
-            _detailTabs.TabPages.Add(_advancedTab2)
+            _detailTabs.TabPages.Add(_advancedTab)
             _detailTabs.TabPages.Add(_diagnosticsTab)
         End If
         _extraTabsVisible = Not _extraTabsVisible

@@ -13,7 +13,7 @@ Partial Public Class MainForm
 
     Private _appName As String
     Private _currentUser As String
-    Private _currentCode As String
+    Private _password As String
 
     Private _nameCache As Dictionary(Of String, String)
     Private _profileValues As Dictionary(Of String, String)
@@ -23,10 +23,10 @@ Partial Public Class MainForm
 
     Private _canContinue As Boolean
 
-    Private _baseName As String
+    Private _dataFolder As String
     Private _appDirectory As String
 
-    Private _advancedTab2 As TabPage
+    Private _advancedTab As TabPage
     Private _diagnosticsTab As TabPage
     Private _extraTabsVisible As Boolean
     Private _retryAttempts As Integer
@@ -55,13 +55,13 @@ Partial Public Class MainForm
     Public Sub RunStartupCheck()
         Dim sharedpathconfigfilename As String
         Dim sDBfilename As String
-        Dim sTextLine As String
+        Dim sDatabaseVersion As String
         Dim cnstrbuilder As SQLiteConnectionStringBuilder = New SQLiteConnectionStringBuilder
         Dim dValidityDate As DateTime
         Dim sNewSharedPath As String
 
 
-        _currentCode = String.Empty ' Currently logged user
+        _password = String.Empty
 
 
         _currentUser = FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileVersion
@@ -73,27 +73,27 @@ Partial Public Class MainForm
         _appDirectory = System.Reflection.Assembly.GetExecutingAssembly.Location()
         _appDirectory = Mid(_appDirectory, 1, _appDirectory.LastIndexOf(System.IO.Path.DirectorySeparatorChar) + 1)
 
-        _baseName = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & System.IO.Path.DirectorySeparatorChar & ResourceStrings.GetString(642349513) & System.IO.Path.DirectorySeparatorChar
+        _dataFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & System.IO.Path.DirectorySeparatorChar & ResourceStrings.GetString(642349513) & System.IO.Path.DirectorySeparatorChar
 
-        If Mid(_baseName, Len(_baseName), 1) <> System.IO.Path.DirectorySeparatorChar Then
-            _baseName &= System.IO.Path.DirectorySeparatorChar
+        If Mid(_dataFolder, Len(_dataFolder), 1) <> System.IO.Path.DirectorySeparatorChar Then
+            _dataFolder &= System.IO.Path.DirectorySeparatorChar
         End If
 
-        If Not System.IO.Directory.Exists(_baseName) Then
-            System.IO.Directory.CreateDirectory(_baseName)
+        If Not System.IO.Directory.Exists(_dataFolder) Then
+            System.IO.Directory.CreateDirectory(_dataFolder)
         End If
 
-        sharedpathconfigfilename = _baseName & ResourceStrings.GetString(642349567)
+        sharedpathconfigfilename = _dataFolder & ResourceStrings.GetString(642349567)
 
         If Not System.IO.File.Exists(sharedpathconfigfilename) Then
 
             If Mid(_appDirectory, Len(_appDirectory), 1) <> System.IO.Path.DirectorySeparatorChar Then
                 If System.IO.File.Exists(_appDirectory & System.IO.Path.DirectorySeparatorChar & ResourceStrings.GetString(642349078)) Then
-                    My.Forms.ConnectionSettingsForm.Path = _baseName
+                    My.Forms.ConnectionSettingsForm.Path = _dataFolder
                 End If
             Else
                 If System.IO.File.Exists(_appDirectory & ResourceStrings.GetString(642349078)) Then
-                    My.Forms.ConnectionSettingsForm.Path = _baseName
+                    My.Forms.ConnectionSettingsForm.Path = _dataFolder
                 End If
             End If
 
@@ -162,12 +162,12 @@ Partial Public Class MainForm
             If Not System.IO.File.Exists(sDBfilename) Then
                 InitializeDatabase()
             Else
-                sTextLine = QueryString()
+                sDatabaseVersion = ReadDatabaseVersion()
                 ' Add version number comparison between User config and shared version
-                If Mid(sTextLine, 1, sTextLine.IndexOf(ResourceStrings.GetString(642340500), sTextLine.IndexOf(ResourceStrings.GetString(642340500)) + 1)) <> Mid(_currentUser, 1, _currentUser.IndexOf(ResourceStrings.GetString(642340500), _currentUser.IndexOf(ResourceStrings.GetString(642340500)) + 1)) Then
+                If Mid(sDatabaseVersion, 1, sDatabaseVersion.IndexOf(ResourceStrings.GetString(642340500), sDatabaseVersion.IndexOf(ResourceStrings.GetString(642340500)) + 1)) <> Mid(_currentUser, 1, _currentUser.IndexOf(ResourceStrings.GetString(642340500), _currentUser.IndexOf(ResourceStrings.GetString(642340500)) + 1)) Then
 
                     ' Check if Main database needs update (by its version number, current major and minor versions)
-                    If IsOlderVersion(_currentUser, sTextLine) Then
+                    If IsOlderVersion(_currentUser, sDatabaseVersion) Then
                         MsgBox(ResourceStrings.GetString(642344719), MsgBoxStyle.Exclamation, ResourceStrings.GetString(642344823))
                     Else
                         Dim sLocalAppVersion As String
@@ -212,10 +212,10 @@ Partial Public Class MainForm
                     Close()
                     Return
                 Else
-                    ImportFile(_baseName & ResourceStrings.GetString(642344048), True)
-                    _currentCode = ReadValue(ResourceStrings.GetString(642344038))
-                    If _currentCode <> String.Empty Then
-                        My.Forms.PasswordPromptForm.SetExpectedPassword(_currentCode)
+                    ImportFile(_dataFolder & ResourceStrings.GetString(642344048), True)
+                    _password = ReadValue(ResourceStrings.GetString(642344038))
+                    If _password <> String.Empty Then
+                        My.Forms.PasswordPromptForm.SetExpectedPassword(_password)
                         My.Forms.PasswordPromptForm.ShowDialog()
                         If Not My.Forms.PasswordPromptForm.IsPasswordMatch() Then
                             _canContinue = False
@@ -257,7 +257,7 @@ Partial Public Class MainForm
                 _mainTabs.TabPages(3).Enabled = False
                 _mainTabs.TabPages(5).Enabled = False
 
-                _advancedTab2 = _detailTabs.TabPages(1)
+                _advancedTab = _detailTabs.TabPages(1)
                 _diagnosticsTab = _detailTabs.TabPages(2)
 
                 _detailTabs.Controls.RemoveAt(1)
@@ -547,7 +547,7 @@ Partial Public Class MainForm
     ''' The version of the shared database: the row InitializeDatabase stores and the updater
     ''' rewrites. No row gives an empty string.
     ''' </summary>
-    Public Function QueryString() As String
+    Public Function ReadDatabaseVersion() As String
         Return QueryFirstValue("SELECT Version FROM Version")
     End Function
 
