@@ -12,7 +12,7 @@ Inherits System.Windows.Forms.Form
 
     ' Controls
     Private _clockLabel As System.Windows.Forms.Label
-    Private _secondTimer As System.Timers.Timer
+    Private _clockTimer As System.Timers.Timer
     Private _firstHourlyTimer As System.Timers.Timer
     Private _secondHourlyTimer As System.Timers.Timer
     Private _pollTimer As System.Timers.Timer
@@ -411,12 +411,12 @@ Inherits System.Windows.Forms.Form
 
         If RunStartupChecks() Then
 
-            _secondTimer = New System.Timers.Timer
-            _secondTimer.Interval = 1000
+            _clockTimer = New System.Timers.Timer
+            _clockTimer.Interval = 1000
             ' Elapsed is raised on the form's thread, so the handlers can touch controls directly.
-            _secondTimer.SynchronizingObject = Me
-            AddHandler _secondTimer.Elapsed, AddressOf OnClockTick
-            _secondTimer.Enabled = True
+            _clockTimer.SynchronizingObject = Me
+            AddHandler _clockTimer.Elapsed, AddressOf OnClockTick
+            _clockTimer.Enabled = True
 
             _pollTimer = New System.Timers.Timer
             _pollTimer.Interval = 10000

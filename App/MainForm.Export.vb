@@ -242,7 +242,7 @@ Partial Public Class MainForm
                                     ' field's format text.
                                     line = line & UnescapeText(exportFields(1)(index - 1)) & FormatTimeTemplate(exportFields(4)(index - 1), duration) & UnescapeText(exportFields(2)(index - 1))
                                 ElseIf (fieldType = ResourceStrings.ReadResourceString(-511259437)) Then
-                                    line = line & UnescapeText(exportFields(1)(index - 1)) & details.ToString() & UnescapeText(exportFields(2)(index - 1))
+                                    line = line & UnescapeText(exportFields(1)(index - 1)) & details & UnescapeText(exportFields(2)(index - 1))
                                 ElseIf (fieldType = ResourceStrings.ReadResourceString(-511259423)) Then
                                     ' The value comes from a stored setting named from
                                     ' settingPrefix, a fixed part and the field name.
@@ -263,7 +263,7 @@ Partial Public Class MainForm
                             Next index
 
                             'Write Only If Duration Is Over
-                            If (CDec(duration) > 0) Then
+                            If (duration > 0) Then
                                 writer.Write(rowPrefix)
                                 writer.Write(line)
                                 writer.Write(rowSuffix)
@@ -363,7 +363,7 @@ Partial Public Class MainForm
                             Case ResourceStrings.ReadResourceString(-511259449)
                                 line = line & UnescapeText(exportFields(1)(index - 1)) & FormatTimeTemplate(exportFields(4)(index - 1), duration) & UnescapeText(exportFields(2)(index - 1))
                             Case ResourceStrings.ReadResourceString(-511259437)
-                                line = line & UnescapeText(exportFields(1)(index - 1)) & details.ToString() & UnescapeText(exportFields(2)(index - 1))
+                                line = line & UnescapeText(exportFields(1)(index - 1)) & details & UnescapeText(exportFields(2)(index - 1))
                             Case ResourceStrings.ReadResourceString(-511259423)
                                 line = line & UnescapeText(exportFields(1)(index - 1)) & GetSetting(settingPrefix & ResourceStrings.ReadResourceString(-511274584) & exportFields(0)(index - 1), -1) & UnescapeText(exportFields(2)(index - 1))
                             Case ResourceStrings.ReadResourceString(-511268639)
@@ -378,7 +378,7 @@ Partial Public Class MainForm
                     Next index
 
                     'Write Only If Duration Is Over
-                    If (CDec(duration) > 0) Then
+                    If (duration > 0) Then
                         writer.Write(rowPrefix)
                         writer.Write(line)
                         writer.Write(rowSuffix)

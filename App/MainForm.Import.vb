@@ -415,7 +415,7 @@ Partial Public Class MainForm
                                         Next
                                         sql &= ResourceStrings.ReadResourceString(-511269116)
                                         command.CommandText = sql
-                                        insertedCount = CStr(0)
+                                        insertedCount = "0"
 
                                         If hasScripts Then
                                             Try

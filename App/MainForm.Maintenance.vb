@@ -237,8 +237,8 @@ Partial Public Class MainForm
                                     End If
                                     reader.Close()
                                 Catch ex As SQLiteException
-                                    WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), (ResourceStrings.ReadResourceString(-511265767) & ex.Message), True)
-                                    Throw New ApplicationException((ResourceStrings.ReadResourceString(-511264830) & ex.Message))
+                                    WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511265767) & ex.Message, True)
+                                    Throw New ApplicationException(ResourceStrings.ReadResourceString(-511264830) & ex.Message)
                                 Finally
                                     Try
                                         _dataLock.ReleaseReaderLock()
@@ -266,7 +266,7 @@ Partial Public Class MainForm
                         _dataLock.AcquireReaderLock(_readTimeout)
                         locked = True
                     Catch e As Exception
-                        Throw New AppException((ResourceStrings.ReadResourceString(-511264934)))
+                        Throw New AppException(ResourceStrings.ReadResourceString(-511264934))
                     End Try
                     If locked Then
                         Try
@@ -278,8 +278,8 @@ Partial Public Class MainForm
                             End If
                             reader.Close()
                         Catch ex As SQLiteException
-                            WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), (ResourceStrings.ReadResourceString(-511264998) & ex.Message), True)
-                            Throw New ApplicationException((ResourceStrings.ReadResourceString(-511265073) & ex.Message))
+                            WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511264998) & ex.Message, True)
+                            Throw New ApplicationException(ResourceStrings.ReadResourceString(-511265073) & ex.Message)
                         Finally
                             Try
                                 _dataLock.ReleaseReaderLock()
@@ -327,13 +327,12 @@ Partial Public Class MainForm
             cutoff = DateTime.ParseExact(Now.ToString(ResourceStrings.ReadResourceString(-511268401)) & ResourceStrings.ReadResourceString(-511265165), ResourceStrings.ReadResourceString(-511271423), Nothing)
             cutoff = cutoff.AddDays(days * -1)
 
-            Dim sPrevious As String = _dataFolder & ResourceStrings.ReadResourceString(-511273493)
-            If File.Exists(sPrevious) Then
+            Dim logFile As String = _dataFolder & ResourceStrings.ReadResourceString(-511273493)
+            If File.Exists(logFile) Then
                 Dim builder As New SQLiteConnectionStringBuilder
-                builder.DataSource = sPrevious
+                builder.DataSource = logFile
                 builder.FailIfMissing = False
-                Dim previousConnection As String = builder.ToString
-                connection.ConnectionString = previousConnection
+                connection.ConnectionString = builder.ToString
 
                 connection.Open()
                 Dim command As SQLiteCommand
@@ -346,13 +345,13 @@ Partial Public Class MainForm
                     locked = True
                 Catch e As Exception
                     connection.Close()
-                    Throw New AppException((ResourceStrings.ReadResourceString(-511264934)))
+                    Throw New AppException(ResourceStrings.ReadResourceString(-511264934))
                 End Try
                 If locked Then
                     Try
                         Dim deleted As Integer = command.ExecuteNonQuery()
                         If deleted > 0 Then
-                            WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), (ResourceStrings.ReadResourceString(-511266354) & deleted.ToString & ResourceStrings.ReadResourceString(-511266339)), True)
+                            WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511266354) & deleted.ToString & ResourceStrings.ReadResourceString(-511266339), True)
                         End If
                         ' The second statement runs only after more than 40 deletions, so small
                         ' purges skip compaction.
@@ -412,13 +411,13 @@ Partial Public Class MainForm
                 locked = True
             Catch e As Exception
                 connection.Close()
-                Throw New AppException((ResourceStrings.ReadResourceString(-511266732)))
+                Throw New AppException(ResourceStrings.ReadResourceString(-511266732))
             End Try
             If locked Then
                 Try
                     Dim deleted As Integer = command.ExecuteNonQuery()
                     If deleted > 0 Then
-                        WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), (ResourceStrings.ReadResourceString(-511266354) & deleted.ToString & ResourceStrings.ReadResourceString(-511266798)), True)
+                        WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511266354) & deleted.ToString & ResourceStrings.ReadResourceString(-511266798), True)
                     End If
                     ' Same 40-row threshold for running the second statement.
                     If deleted > 40 Then

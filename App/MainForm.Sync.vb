@@ -26,67 +26,67 @@ Partial Public Class MainForm
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511261126), True)
 
         Dim ErrorStatus As Integer
-        Dim PlaceDatabase As String
-        Dim sqlDB As String
+        Dim exportDir As String
+        Dim backupFile As String
 
-        Dim checkInCbxNewVal As String
+        Dim backupPrimaryCol As String
 
         Dim hasContentChanged As Boolean
-        Dim updateItem As Integer
+        Dim updatedCount As Integer
 
-        Dim conStr As SQLiteConnectionStringBuilder
+        Dim builder As SQLiteConnectionStringBuilder
 
         Dim i As Integer
 
-        Dim com As SQLiteConnection = New SQLiteConnection()
-        Dim vender As SQLiteCommand = Nothing
-        Dim ConcurrentCon As SQLiteConnection = New SQLiteConnection()
-        Dim comm As SQLiteCommand = Nothing
-        ' TableRow holds three settings rows of eight slots each. Slot 0 is the setting name, 1
+        Dim mainConnection As SQLiteConnection = New SQLiteConnection()
+        Dim mainCommand As SQLiteCommand = Nothing
+        Dim backupConnection As SQLiteConnection = New SQLiteConnection()
+        Dim backupCommand As SQLiteCommand = Nothing
+        ' settingRows holds three settings rows of eight slots each. Slot 0 is the setting name, 1
         ' its kind, 2 its current value, 3 the value read from the backup, 4 a file name pattern,
         ' 5 a value looked up from slot 2, and 6 the value found in the backup for slot 3. Unset
         ' slots stay Nothing.
-        Dim TableRow As String()() = New String(2)() {}
+        Dim settingRows As String()() = New String(2)() {}
         WriteLogEntry(ResourceStrings.ReadResourceString(-511272387), ResourceStrings.ReadResourceString(-511262256), True)
 
-        Dim reader As SQLiteTransaction
+        Dim transaction As SQLiteTransaction
         Dim transactionOpen As Boolean
-        Dim rdr As SQLiteDataReader
+        Dim reader As SQLiteDataReader
 
         Dim hasRows As Boolean
-        Dim isOpen As Boolean
+        Dim lockTaken As Boolean
         Dim correctValue As Boolean
-        TableRow(0) = New String(7) {}
-        TableRow(1) = New String(7) {}
-        TableRow(2) = New String(7) {}
+        settingRows(0) = New String(7) {}
+        settingRows(1) = New String(7) {}
+        settingRows(2) = New String(7) {}
         hasContentChanged = False
         transactionOpen = False
-        reader = Nothing
+        transaction = Nothing
         correctValue = True
         hasRows = True
         'initial value
-        checkInCbxNewVal = String.Empty
+        backupPrimaryCol = String.Empty
         ErrorStatus = 0
         Try
-            TableRow(0)(0) = ResourceStrings.ReadResourceString(-511267895)
-            TableRow(0)(1) = ResourceStrings.ReadResourceString(-511277524)
+            settingRows(0)(0) = ResourceStrings.ReadResourceString(-511267895)
+            settingRows(0)(1) = ResourceStrings.ReadResourceString(-511277524)
 
-            TableRow(0)(2) = GetSetting(TableRow(0)(0), -1)
-            TableRow(0)(4) = String.Empty
+            settingRows(0)(2) = GetSetting(settingRows(0)(0), -1)
+            settingRows(0)(4) = String.Empty
 
-            TableRow(1)(0) = ResourceStrings.ReadResourceString(-511259527)
-            TableRow(1)(1) = ResourceStrings.ReadResourceString(-511278903)
+            settingRows(1)(0) = ResourceStrings.ReadResourceString(-511259527)
+            settingRows(1)(1) = ResourceStrings.ReadResourceString(-511278903)
 
-            TableRow(1)(2) = GetSetting(TableRow(1)(0), -1)
+            settingRows(1)(2) = GetSetting(settingRows(1)(0), -1)
             'File name pattern
-            TableRow(1)(4) = _currentUser + ResourceStrings.ReadResourceString(-511258804) + LookupValue(TableRow(1)(2), ResourceStrings.ReadResourceString(-511278903), ResourceStrings.ReadResourceString(-511258664))
+            settingRows(1)(4) = _currentUser + ResourceStrings.ReadResourceString(-511258804) + LookupValue(settingRows(1)(2), ResourceStrings.ReadResourceString(-511278903), ResourceStrings.ReadResourceString(-511258664))
 
-            TableRow(2)(0) = ResourceStrings.ReadResourceString(-511258950)
-            TableRow(2)(1) = ResourceStrings.ReadResourceString(-511278903)
+            settingRows(2)(0) = ResourceStrings.ReadResourceString(-511258950)
+            settingRows(2)(1) = ResourceStrings.ReadResourceString(-511278903)
 
-            TableRow(2)(2) = GetSetting(TableRow(2)(0), -1)
+            settingRows(2)(2) = GetSetting(settingRows(2)(0), -1)
             'File name pattern
-            TableRow(2)(4) = _currentUser + ResourceStrings.ReadResourceString(-511260196) + LookupValue(TableRow(2)(2), ResourceStrings.ReadResourceString(-511278903), ResourceStrings.ReadResourceString(-511258664))
+            settingRows(2)(4) = _currentUser + ResourceStrings.ReadResourceString(-511260196) + LookupValue(settingRows(2)(2), ResourceStrings.ReadResourceString(-511278903), ResourceStrings.ReadResourceString(-511258664))
 
             ' These three settings are captured before the sync, so the comparison near the end
             ' can detect that the sync changed them and reload the grid.
@@ -99,81 +99,81 @@ Partial Public Class MainForm
 
 
             'Backup database file.
-            sqlDB = _backupRoot + ResourceStrings.ReadResourceString(-511274013)
+            backupFile = _backupRoot + ResourceStrings.ReadResourceString(-511274013)
 
-            If (File.Exists(sqlDB)) Then
+            If (File.Exists(backupFile)) Then
 
                 If PwdDatabaseFile() Then
                     'Construct database connections.
-                    com.ConnectionString = _connectionString
+                    mainConnection.ConnectionString = _connectionString
 
-                    conStr = New SQLiteConnectionStringBuilder()
-                    conStr.DataSource = sqlDB
-                    conStr.Password = ResourceStrings.ReadResourceString(-511273994)
+                    builder = New SQLiteConnectionStringBuilder()
+                    builder.DataSource = backupFile
+                    builder.Password = ResourceStrings.ReadResourceString(-511273994)
                     ' FailIfMissing makes Open throw if the file disappears after the existence
                     ' check, instead of creating a new empty database without the password data.
-                    conStr.FailIfMissing = True
-                    Dim connectionString = conStr.ToString()
+                    builder.FailIfMissing = True
+                    Dim connectionString = builder.ToString()
 
 
                     ' The file is checked again after PwdDatabaseFile. If it is gone, nothing is
                     ' opened or locked and the status stays 0.
-                    If (File.Exists(sqlDB)) Then
+                    If (File.Exists(backupFile)) Then
 
                         'Construct database connections.
-                        ConcurrentCon.ConnectionString = connectionString
-                        ' Reads come from the backup through ConcurrentCon. All writes go through
-                        ' com, which uses _connectionString, and its transactions.
-                        ConcurrentCon.Open()
-                        com.Open()
-                        vender = com.CreateCommand()
+                        backupConnection.ConnectionString = connectionString
+                        ' Reads come from the backup through backupConnection. All writes go through
+                        ' mainConnection, which uses _connectionString, and its transactions.
+                        backupConnection.Open()
+                        mainConnection.Open()
+                        mainCommand = mainConnection.CreateCommand()
 
 
                         'Read second database for changed value.
-                        comm = ConcurrentCon.CreateCommand()
-                        comm.CommandText = ResourceStrings.ReadResourceString(-511262217)
-                        comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511262378), _currentUser)
+                        backupCommand = backupConnection.CreateCommand()
+                        backupCommand.CommandText = ResourceStrings.ReadResourceString(-511262217)
+                        backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511262378), _currentUser)
 
                         Try
 
-                            rdr = comm.ExecuteReader()
+                            reader = backupCommand.ExecuteReader()
 
                             'Try to read first line.
-                            rdr.Read()
+                            reader.Read()
 
                             ' HasRows is tested after Read, so an empty result leaves
-                            ' checkInCbxNewVal as String.Empty. If primaryCol is non-empty, that
+                            ' backupPrimaryCol as String.Empty. If primaryCol is non-empty, that
                             ' still counts as changed.
-                            If rdr.HasRows Then
-                                checkInCbxNewVal = rdr(0)
+                            If reader.HasRows Then
+                                backupPrimaryCol = reader(0)
                             End If
 
-                            rdr.Close()
+                            reader.Close()
                         Catch ex As SQLiteException
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511262344) & ex.Message, True)
                             Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511262422) & ex.Message)
                         End Try
 
                         'Compare values, if different then the content has changed.
-                        If (checkInCbxNewVal <> primaryCol) Then
+                        If (backupPrimaryCol <> primaryCol) Then
                             hasContentChanged = True
                         End If
 
                         'Lock data synchronization between this process and user processes
-                        updateItem = 0
-                        isOpen = False
+                        updatedCount = 0
+                        lockTaken = False
                         Try
                             ' AcquireWriterLock throws when _writeTimeout elapses. That is mapped
                             ' to AppException, and the outer handler turns it into status 0 with
                             ' nothing written. A busy lock therefore counts as a skipped round,
                             ' not an error.
                             _dataLock.AcquireWriterLock(_writeTimeout)
-                            isOpen = True
+                            lockTaken = True
                         Catch ex As Exception
                             Throw New AppException(ResourceStrings.ReadResourceString(-511271837))
                         End Try
 
-                        If (isOpen) Then
+                        If (lockTaken) Then
                             Try
                                 ' Rows are copied from the backup only when its first value
                                 ' differs from primaryCol or a full sync was requested. Otherwise
@@ -184,31 +184,31 @@ Partial Public Class MainForm
                                     _forceSync = False
                                     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511262526), True)
                                     'Open transaction
-                                    reader = com.BeginTransaction()
+                                    transaction = mainConnection.BeginTransaction()
                                     transactionOpen = True
 
-                                    vender.CommandText = ResourceStrings.ReadResourceString(-511262587)
-                                    vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276272), False)
+                                    mainCommand.CommandText = ResourceStrings.ReadResourceString(-511262587)
+                                    mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276272), False)
                                     Try
-                                        vender.ExecuteNonQuery()
+                                        mainCommand.ExecuteNonQuery()
                                     Catch ex As SQLiteException
                                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511262641) & ex.Message, True)
                                         Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511262618) & ex.Message)
                                     End Try
 
-                                    vender.CommandText = ResourceStrings.ReadResourceString(-511262718)
-                                    comm.CommandText = ResourceStrings.ReadResourceString(-511261816)
-                                    comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511262378), _currentUser)
+                                    mainCommand.CommandText = ResourceStrings.ReadResourceString(-511262718)
+                                    backupCommand.CommandText = ResourceStrings.ReadResourceString(-511261816)
+                                    backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511262378), _currentUser)
 
                                     Try
-                                        rdr = comm.ExecuteReader()
+                                        reader = backupCommand.ExecuteReader()
 
                                         ' hasRows is set to False just before the read, so an
                                         ' empty result from the backup sends the run down the
                                         ' rejection path (status 10, rollback, controls disabled).
                                         hasRows = False
 
-                                        While rdr.Read()
+                                        While reader.Read()
 
                                             ' DoEvents lets UI handlers run on this thread while
                                             ' the writer lock is held. ReaderWriterLock turns this
@@ -219,20 +219,20 @@ Partial Public Class MainForm
 
                                             hasRows = True
 
-                                            vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276272), False)
-                                            vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276253), rdr(0))
-                                            vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276345), rdr(1))
-                                            ' updateItem adds up the row counts from
+                                            mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276272), False)
+                                            mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276253), reader(0))
+                                            mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276345), reader(1))
+                                            ' updatedCount adds up the row counts from
                                             ' ExecuteNonQuery. It only decides whether a log entry
                                             ' is written.
-                                            updateItem = updateItem + vender.ExecuteNonQuery()
+                                            updatedCount = updatedCount + mainCommand.ExecuteNonQuery()
 
                                             ' The backup value is kept in slot 3 of whichever
                                             ' tracked row has the same name. Names not tracked in
-                                            ' TableRow are still written.
+                                            ' settingRows are still written.
                                             For i = 0 To 2
-                                                If TableRow(i)(0) = rdr(0) Then
-                                                    TableRow(i)(3) = rdr(1)
+                                                If settingRows(i)(0) = reader(0) Then
+                                                    settingRows(i)(3) = reader(1)
                                                 End If
                                             Next
 
@@ -241,15 +241,15 @@ Partial Public Class MainForm
                                             ' marks the backup as not matching. The whole run is
                                             ' then rolled back.
                                             If (GetSetting(ResourceStrings.ReadResourceString(-511271297), -1) <> String.Empty) Then
-                                                If rdr(0) = ResourceStrings.ReadResourceString(-511271297) Then
-                                                    If GetSetting(ResourceStrings.ReadResourceString(-511271297), -1) <> rdr(1) Then
+                                                If reader(0) = ResourceStrings.ReadResourceString(-511271297) Then
+                                                    If GetSetting(ResourceStrings.ReadResourceString(-511271297), -1) <> reader(1) Then
                                                         correctValue = False
                                                     End If
                                                 End If
                                             End If
 
                                         End While
-                                        rdr.Close()
+                                        reader.Close()
                                     Catch ex As SQLiteException
                                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511261862) & ex.Message, True)
                                         Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511261835) & ex.Message)
@@ -258,7 +258,7 @@ Partial Public Class MainForm
                                 End If
 
                                 If (correctValue And hasRows) Then
-                                    If updateItem > 0 Then
+                                    If updatedCount > 0 Then
                                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511261931), True)
                                     End If
 
@@ -266,7 +266,7 @@ Partial Public Class MainForm
                                         Try
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511262015), True)
                                             'Commit transaction
-                                            reader.Commit()
+                                            transaction.Commit()
                                             transactionOpen = False
                                         Catch ex As SQLiteException
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511262070) & ex.Message, True)
@@ -277,40 +277,40 @@ Partial Public Class MainForm
 
                                     'Get rows from second database.
 
-                                    updateItem = 0
+                                    updatedCount = 0
                                     transactionOpen = False
                                     For i = 0 To 2
                                         ' If the backup was not read, slot 3 takes the current
                                         ' setting. Slot 2 and slot 3 are then equal, and only a
                                         ' slot 5 and slot 6 mismatch can mark the row as changed.
                                         If Not hasContentChanged Then
-                                            TableRow(i)(3) = TableRow(i)(2)
+                                            settingRows(i)(3) = settingRows(i)(2)
                                         End If
 
                                         ' VB string comparison treats Nothing as equal to
                                         ' String.Empty, so a slot that was never filled fails this
                                         ' test just as an empty one does.
-                                        If TableRow(i)(3) <> String.Empty Then
-                                            comm = ConcurrentCon.CreateCommand()
-                                            comm.CommandText = ResourceStrings.ReadResourceString(-511262137)
-                                            comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), TableRow(i)(3))
-                                            comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), TableRow(i)(1))
+                                        If settingRows(i)(3) <> String.Empty Then
+                                            backupCommand = backupConnection.CreateCommand()
+                                            backupCommand.CommandText = ResourceStrings.ReadResourceString(-511262137)
+                                            backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), settingRows(i)(3))
+                                            backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), settingRows(i)(1))
                                             Try
 
-                                                rdr = comm.ExecuteReader()
+                                                reader = backupCommand.ExecuteReader()
 
-                                                rdr.Read()
+                                                reader.Read()
 
-                                                If rdr.HasRows Then
+                                                If reader.HasRows Then
 
                                                     ' Slot 5 comes from the current setting and slot 6
                                                     ' from the backup. The two are compared below to
                                                     ' decide whether the row is rewritten.
-                                                    TableRow(i)(5) = LookupValue(TableRow(i)(2), TableRow(i)(1), ResourceStrings.ReadResourceString(-511276535))
-                                                    TableRow(i)(6) = rdr(0)
+                                                    settingRows(i)(5) = LookupValue(settingRows(i)(2), settingRows(i)(1), ResourceStrings.ReadResourceString(-511276535))
+                                                    settingRows(i)(6) = reader(0)
                                                 End If
 
-                                                rdr.Close()
+                                                reader.Close()
                                             Catch ex As SQLiteException
                                                 WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511262344) & ex.Message, True)
                                                 Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511255089) & ex.Message)
@@ -321,12 +321,12 @@ Partial Public Class MainForm
                                     Next
 
                                     For i = 0 To 2
-                                        If TableRow(i)(3) <> String.Empty Then
+                                        If settingRows(i)(3) <> String.Empty Then
                                             ' A row is rewritten when the backup's value for it
                                             ' differs from the local lookup, or when the backup
                                             ' and current setting values differ.
-                                            If ((TableRow(i)(5) <> TableRow(i)(6)) Or
-                                                (TableRow(i)(2) <> TableRow(i)(3)) Or _forceSync) Then
+                                            If ((settingRows(i)(5) <> settingRows(i)(6)) Or
+                                                (settingRows(i)(2) <> settingRows(i)(3)) Or _forceSync) Then
 
                                                 _forceSync = False
                                                 hasContentChanged = True
@@ -339,17 +339,17 @@ Partial Public Class MainForm
                                                     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511255065), True)
 
                                                     'Open transaction
-                                                    reader = com.BeginTransaction()
+                                                    transaction = mainConnection.BeginTransaction()
 
                                                     transactionOpen = True
                                                 End If
 
-                                                vender.CommandText = ResourceStrings.ReadResourceString(-511255121)
-                                                vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), TableRow(i)(3))
-                                                vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), TableRow(i)(1))
+                                                mainCommand.CommandText = ResourceStrings.ReadResourceString(-511255121)
+                                                mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), settingRows(i)(3))
+                                                mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), settingRows(i)(1))
 
                                                 Try
-                                                    vender.ExecuteNonQuery()
+                                                    mainCommand.ExecuteNonQuery()
 
                                                 Catch ex As SQLiteException
                                                     WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511262641) & ex.Message, True)
@@ -357,25 +357,25 @@ Partial Public Class MainForm
                                                 End Try
 
 
-                                                vender.CommandText = ResourceStrings.ReadResourceString(-511255268)
-                                                comm.CommandText = ResourceStrings.ReadResourceString(-511255401)
-                                                comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), TableRow(i)(3))
-                                                comm.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), TableRow(i)(1))
+                                                mainCommand.CommandText = ResourceStrings.ReadResourceString(-511255268)
+                                                backupCommand.CommandText = ResourceStrings.ReadResourceString(-511255401)
+                                                backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), settingRows(i)(3))
+                                                backupCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), settingRows(i)(1))
                                                 Try
-                                                    rdr = comm.ExecuteReader()
+                                                    reader = backupCommand.ExecuteReader()
 
-                                                    While rdr.Read()
+                                                    While reader.Read()
                                                         Application.DoEvents()
 
-                                                        vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), rdr(0))
-                                                        vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), rdr(1))
-                                                        vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276253), rdr(2))
-                                                        vender.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276345), rdr(3))
-                                                        updateItem = updateItem + vender.ExecuteNonQuery()
+                                                        mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261300), reader(0))
+                                                        mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511261282), reader(1))
+                                                        mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276253), reader(2))
+                                                        mainCommand.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511276345), reader(3))
+                                                        updatedCount = updatedCount + mainCommand.ExecuteNonQuery()
 
                                                     End While
                                                     'Closing reader 
-                                                    rdr.Close()
+                                                    reader.Close()
 
                                                 Catch ex As SQLiteException
                                                     WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511261862) & ex.Message, True)
@@ -385,14 +385,14 @@ Partial Public Class MainForm
                                             Else
                                                 ' Clearing slot 3 marks the row as unchanged, so the
                                                 ' file cleanup below skips it.
-                                                TableRow(i)(3) = String.Empty
+                                                settingRows(i)(3) = String.Empty
                                             End If
                                         End If
 
                                     Next
 
 
-                                    If updateItem > 0 Then
+                                    If updatedCount > 0 Then
                                         WriteLogEntry(ResourceStrings.ReadResourceString(-511271378), ResourceStrings.ReadResourceString(-511254582), True)
                                     End If
 
@@ -400,7 +400,7 @@ Partial Public Class MainForm
                                     If transactionOpen Then
                                         Try
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511254545), True)
-                                            reader.Commit()
+                                            transaction.Commit()
                                             transactionOpen = False
                                         Catch ex As SQLiteException
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511254616) & ex.Message, True)
@@ -417,22 +417,22 @@ Partial Public Class MainForm
                                             ErrorStatus = 2
                                         End If
 
-                                        PlaceDatabase = _backupRoot + ResourceStrings.ReadResourceString(-511267917) + Path.DirectorySeparatorChar
+                                        exportDir = _backupRoot + ResourceStrings.ReadResourceString(-511267917) + Path.DirectorySeparatorChar
 
-                                        If Directory.Exists(PlaceDatabase) Then
+                                        If Directory.Exists(exportDir) Then
 
                                             For i = 0 To 2
                                                 ' Files matching slot 4 are deleted only for rows of
                                                 ' this kind that changed. Row 0's slot 4 is always
                                                 ' empty.
-                                                If (TableRow(i)(3) <> String.Empty) And (TableRow(i)(1) = ResourceStrings.ReadResourceString(-511278903)) Then
-                                                    If ((TableRow(i)(5) <> TableRow(i)(6)) Or (TableRow(i)(2) <> TableRow(i)(3))) Then
+                                                If (settingRows(i)(3) <> String.Empty) And (settingRows(i)(1) = ResourceStrings.ReadResourceString(-511278903)) Then
+                                                    If ((settingRows(i)(5) <> settingRows(i)(6)) Or (settingRows(i)(2) <> settingRows(i)(3))) Then
 
-                                                        Dim lasrFiles As String() =
-                                                                Directory.GetFiles(PlaceDatabase, TableRow(i)(4))
+                                                        Dim oldFiles As String() =
+                                                                Directory.GetFiles(exportDir, settingRows(i)(4))
 
-                                                        For Each piename As String In lasrFiles
-                                                            File.Delete(piename)
+                                                        For Each oldFile As String In oldFiles
+                                                            File.Delete(oldFile)
                                                         Next
 
                                                     End If
@@ -481,7 +481,7 @@ Partial Public Class MainForm
                                         Try
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511254767), True)
                                             'Roll back transaction
-                                            reader.Rollback()
+                                            transaction.Rollback()
                                             transactionOpen = False
                                         Catch ex As SQLiteException
                                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511254820) & ex.Message, True)
@@ -543,7 +543,7 @@ Partial Public Class MainForm
                 Try
                     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511254767), True)
                     'Roll back transaction
-                    reader.Rollback()
+                    transaction.Rollback()
                 Catch ex1 As SQLiteException
                     WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511254820) & ex1.Message, True)
                     Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511254900) & ex1.Message)
@@ -559,7 +559,7 @@ Partial Public Class MainForm
                 Try
                     WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511254767), True)
                     'Roll back transaction
-                    reader.Rollback()
+                    transaction.Rollback()
                 Catch ex1 As SQLiteException
                     WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511254820) & ex1.Message, True)
                     Throw New System.ApplicationException(ResourceStrings.ReadResourceString(-511254900) & ex1.Message)
@@ -567,21 +567,20 @@ Partial Public Class MainForm
             End If
 
         Finally
-            ' Both connections are closed on every path. Closing com ends any transaction that was
-            ' not committed.
-            If comm IsNot Nothing Then
-                comm.Dispose()
+            ' Both connections are closed on every path. Closing mainConnection ends any
+            ' transaction that was not committed.
+            If backupCommand IsNot Nothing Then
+                backupCommand.Dispose()
             End If
-            ConcurrentCon.Close()
-            If vender IsNot Nothing Then
-                vender.Dispose()
+            backupConnection.Close()
+            If mainCommand IsNot Nothing Then
+                mainCommand.Dispose()
             End If
-            com.Close()
+            mainConnection.Close()
         End Try
 
-        Dim ReturnStatus = ErrorStatus
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511256085), True)
-        Return ReturnStatus
+        Return ErrorStatus
     End Function
 
 
@@ -626,54 +625,54 @@ Partial Public Class MainForm
     ''' </summary>
     ''' <returns>True if the item has an entry in the database</returns>
     ''' <remarks></remarks>
-    Public Function RecordExists(ByVal Item As String) As Boolean
+    Public Function RecordExists(ByVal recordId As String) As Boolean
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511256192), True)
 
-        Dim ret As Boolean
-        Dim ts As SQLiteConnection = New SQLiteConnection()
+        Dim exists As Boolean
+        Dim connection As SQLiteConnection = New SQLiteConnection()
 
-        ret = False
-        ts.ConnectionString = _connectionString
-        ts.Open()
-        Dim command As SQLiteCommand = ts.CreateCommand()
+        exists = False
+        connection.ConnectionString = _connectionString
+        connection.Open()
+        Dim command As SQLiteCommand = connection.CreateCommand()
         command.CommandText = ResourceStrings.ReadResourceString(-511256158)
-        command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511263388), Item)
+        command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511263388), recordId)
 
-        Dim rdr As SQLiteDataReader
-        Dim writerLock As Boolean
-        writerLock = False
+        Dim reader As SQLiteDataReader
+        Dim lockTaken As Boolean
+        lockTaken = False
         Try
             ' AcquireReaderLock throws on timeout. That becomes an AppException, which this
             ' function does not catch, so it reaches the caller.
             _dataLock.AcquireReaderLock(_readTimeout)
-            writerLock = True
+            lockTaken = True
         Catch ex As Exception
-            ts.Close()
+            connection.Close()
             Throw New AppException(ResourceStrings.ReadResourceString(-511256202))
         End Try
 
-        If writerLock Then
+        If lockTaken Then
             Try
-                rdr = command.ExecuteReader()
-                rdr.Read()
+                reader = command.ExecuteReader()
+                reader.Read()
 
-                If rdr.HasRows Then
-                    ret = True
+                If reader.HasRows Then
+                    exists = True
                 Else
-                    ret = False
+                    exists = False
                 End If
 
-                rdr.Close()
+                reader.Close()
 
             Catch ex As SQLiteException
                 WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511256284) & ex.Message, True)
 
                 ' False is also returned when the query fails, so False means either no entry or
                 ' an error that has been logged.
-                ret = False
+                exists = False
             Finally
                 command.Dispose()
-                ts.Close()
+                connection.Close()
                 Try
                     ' The release is wrapped so that a release failure does not change the result.
                     _dataLock.ReleaseReaderLock()
@@ -683,9 +682,8 @@ Partial Public Class MainForm
             End Try
 
         End If
-        Dim returnValue = ret
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511256355), True)
-        Return returnValue
+        Return exists
     End Function
 
     Public Function GetLastSyncDate() As DateTime
@@ -693,51 +691,51 @@ Partial Public Class MainForm
 
         ' Nothing for a DateTime is DateTime.MinValue. It is returned when the setting is off and
         ' after any exception, so callers must treat MinValue as "no date".
-        Dim ret As DateTime = Nothing
+        Dim result As DateTime = Nothing
 
-        Dim PlaceDatabaseBegin As String
+        Dim sql As String
 
         Try
             If GetSetting(ResourceStrings.ReadResourceString(-511256427), -1) = ResourceStrings.ReadResourceString(-511272908) Then
-                Dim ts As SQLiteConnection = New SQLiteConnection()
-                ts.ConnectionString = _connectionString
-                ts.Open()
-                Dim command As SQLiteCommand = ts.CreateCommand()
+                Dim connection As SQLiteConnection = New SQLiteConnection()
+                connection.ConnectionString = _connectionString
+                connection.Open()
+                Dim command As SQLiteCommand = connection.CreateCommand()
 
 
-                Dim writerLock As Boolean
-                Dim rdr As SQLiteDataReader
+                Dim lockTaken As Boolean
+                Dim reader As SQLiteDataReader
 
                 ' CDbl throws for non-numeric text. The outer Catch then returns MinValue.
                 If CDbl(GetSetting(ResourceStrings.ReadResourceString(-511256392), 0)) > 0 Then
-                    PlaceDatabaseBegin = ResourceStrings.ReadResourceString(-511256512)
+                    sql = ResourceStrings.ReadResourceString(-511256512)
 
-                    PlaceDatabaseBegin += ResourceStrings.ReadResourceString(-511256569)
-                    PlaceDatabaseBegin += ResourceStrings.ReadResourceString(-511256529)
-                    command.CommandText = PlaceDatabaseBegin
+                    sql += ResourceStrings.ReadResourceString(-511256569)
+                    sql += ResourceStrings.ReadResourceString(-511256529)
+                    command.CommandText = sql
                     ' The parameter is sent as text: the setting value with a fixed suffix
                     ' appended.
                     command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511255605), GetSetting(ResourceStrings.ReadResourceString(-511256392), 0) & ResourceStrings.ReadResourceString(-511255589))
-                    writerLock = False
+                    lockTaken = False
                     Try
                         _dataLock.AcquireReaderLock(_readTimeout)
-                        writerLock = True
+                        lockTaken = True
                     Catch ex As Exception
                         Throw New AppException(ResourceStrings.ReadResourceString(-511255576))
                     End Try
 
-                    If writerLock Then
+                    If lockTaken Then
                         Try
-                            rdr = command.ExecuteReader()
+                            reader = command.ExecuteReader()
 
-                            rdr.Read()
-                            If rdr.HasRows Then
+                            reader.Read()
+                            If reader.HasRows Then
                                 ' CDate throws on DBNull. That also ends in MinValue.
-                                ret = CDate(rdr(0))
+                                result = CDate(reader(0))
 
                             End If
 
-                            rdr.Close()
+                            reader.Close()
                         Catch ex As SQLiteException
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511255654) & ex.Message, True)
 
@@ -755,35 +753,35 @@ Partial Public Class MainForm
                 Else
                     ' ParseExact with a Nothing provider uses the current culture, so both format
                     ' strings must produce and parse the same date parts under it.
-                    ret = Date.ParseExact(Now.ToString(ResourceStrings.ReadResourceString(-511268401)) + ResourceStrings.ReadResourceString(-511265165), ResourceStrings.ReadResourceString(-511271423), Nothing)
+                    result = Date.ParseExact(Now.ToString(ResourceStrings.ReadResourceString(-511268401)) + ResourceStrings.ReadResourceString(-511265165), ResourceStrings.ReadResourceString(-511271423), Nothing)
 
-                    PlaceDatabaseBegin = ResourceStrings.ReadResourceString(-511255737)
-                    PlaceDatabaseBegin += ResourceStrings.ReadResourceString(-511256569)
-                    PlaceDatabaseBegin += ResourceStrings.ReadResourceString(-511255794)
-                    command.CommandText = PlaceDatabaseBegin
-                    command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511255763), ret)
-                    writerLock = False
+                    sql = ResourceStrings.ReadResourceString(-511255737)
+                    sql += ResourceStrings.ReadResourceString(-511256569)
+                    sql += ResourceStrings.ReadResourceString(-511255794)
+                    command.CommandText = sql
+                    command.Parameters.AddWithValue(ResourceStrings.ReadResourceString(-511255763), result)
+                    lockTaken = False
                     Try
                         _dataLock.AcquireReaderLock(_readTimeout)
-                        writerLock = True
+                        lockTaken = True
                     Catch ex As Exception
                         Throw New AppException(ResourceStrings.ReadResourceString(-511255759))
                     End Try
 
-                    If writerLock Then
+                    If lockTaken Then
                         Try
-                            rdr = command.ExecuteReader()
-                            rdr.Read()
-                            If rdr.HasRows Then
+                            reader = command.ExecuteReader()
+                            reader.Read()
+                            If reader.HasRows Then
                                 ' IsNumeric returns False for DBNull, so a NULL in the first
                                 ' column also moves the date one day forward.
-                                If Not IsNumeric(rdr(0)) Then
+                                If Not IsNumeric(reader(0)) Then
 
-                                    ret = ret.AddDays(1)
+                                    result = result.AddDays(1)
                                 End If
                             End If
 
-                            rdr.Close()
+                            reader.Close()
                         Catch ex As SQLiteException
                             WriteLogEntry(ResourceStrings.ReadResourceString(-511271919), ResourceStrings.ReadResourceString(-511255815) & ex.Message, True)
 
@@ -800,16 +798,15 @@ Partial Public Class MainForm
                 End If
 
                 command.Dispose()
-                ts.Close()
+                connection.Close()
             End If
         Catch ex As Exception
-            ret = Nothing
+            result = Nothing
         End Try
 
-        Dim returnValue As Date = ret
         WriteLogEntry(ResourceStrings.ReadResourceString(-511278127), ResourceStrings.ReadResourceString(-511255992), True)
 
-        Return returnValue
+        Return result
     End Function
 
 

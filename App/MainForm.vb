@@ -65,7 +65,7 @@ Partial Public Class MainForm
         Dim index As Integer
         ' CommandLineArgs is zero-based, hence index - 1. With no arguments the loop does not run
         ' and the result is False.
-        For index = CInt(1) To My.Application.CommandLineArgs.Count
+        For index = 1 To My.Application.CommandLineArgs.Count
             If UCase(My.Application.CommandLineArgs.Item(index - 1)) = argument Then found = True
         Next index
 
@@ -441,7 +441,7 @@ Partial Public Class MainForm
                     Me.DisableControls()
                     '*Show dialog that the databasefile is locked
                     My.Forms.SplashForm.Show()
-                    My.Forms.SplashForm.SetMessage((ResourceStrings.ReadResourceString(-511272759)))
+                    My.Forms.SplashForm.SetMessage(ResourceStrings.ReadResourceString(-511272759))
 
 
                     ' Waits until the database can be written. Each round sleeps 50 × 100 ms with
@@ -549,7 +549,7 @@ Partial Public Class MainForm
                 ' its default. Int drops a fraction, so 25.9 gives 25, and a value outside the
                 ' valid port range throws and is logged below.
                 If IsNumeric(GetSetting(ResourceStrings.ReadResourceString(-511272250), -1)) Then
-                    If GetSetting(ResourceStrings.ReadResourceString(-511272250), -1) <> CType(0, Single) Then
+                    If GetSetting(ResourceStrings.ReadResourceString(-511272250), -1) <> 0 Then
                         client.Port = Int(GetSetting(ResourceStrings.ReadResourceString(-511272250), -1))
                     End If
                 End If
@@ -787,7 +787,7 @@ Partial Public Class MainForm
 
         Dim result As String
         ' Values beyond the range of TimeSpan, about 10.7 million days, throw OverflowException.
-        Dim span As TimeSpan = TimeSpan.FromSeconds(CType(seconds, Double))
+        Dim span As TimeSpan = TimeSpan.FromSeconds(seconds)
         If template = String.Empty Then
             result = ResourceStrings.ReadResourceString(-511278865)
         Else
@@ -797,15 +797,15 @@ Partial Public Class MainForm
         ' Days, Hours, Minutes and Seconds are the parts of the span, not totals: 90061 seconds
         ' gives 1, 1, 1 and 1. Replacements run in order, so a placeholder whose text contains
         ' another must be replaced first.
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273972), (CType(span.Days, Integer)).ToString(ResourceStrings.ReadResourceString(-511273979)))
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273954), (CType(span.Hours, Integer)).ToString(ResourceStrings.ReadResourceString(-511273979)))
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273961), (CType(span.Minutes, Integer)).ToString(ResourceStrings.ReadResourceString(-511273979)))
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273952), (CType(span.Seconds, Integer)).ToString(ResourceStrings.ReadResourceString(-511273979)))
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273972), span.Days.ToString(ResourceStrings.ReadResourceString(-511273979)))
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273954), span.Hours.ToString(ResourceStrings.ReadResourceString(-511273979)))
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273961), span.Minutes.ToString(ResourceStrings.ReadResourceString(-511273979)))
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273952), span.Seconds.ToString(ResourceStrings.ReadResourceString(-511273979)))
 
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273927), (CType(span.Days, Integer)).ToString())
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273935), (CType(span.Hours, Integer)).ToString())
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273015), (CType(span.Minutes, Integer)).ToString())
-        result = result.Replace(ResourceStrings.ReadResourceString(-511273023), (CType(span.Seconds, Integer)).ToString())
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273927), span.Days.ToString())
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273935), span.Hours.ToString())
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273015), span.Minutes.ToString())
+        result = result.Replace(ResourceStrings.ReadResourceString(-511273023), span.Seconds.ToString())
 
         ' The / operator gives a Double, so totals keep their fraction: 90061 seconds is about
         ' 1.04 days, 25.02 hours and 1501.02 minutes.

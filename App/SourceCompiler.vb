@@ -49,8 +49,8 @@ Public NotInheritable Class SourceCompiler
   Private mAssembly As Assembly
   Private mSubClass As Object = Nothing
   Private mType As Type
-  Private mMethod1 As MethodInfo
-  Private mMethod2 As MethodInfo
+  Private mLoadFileDataMethod As MethodInfo
+  Private mRunSqlMethod As MethodInfo
 
   Public Sub New()
     mCompilerErrors = New CompilerErrorCollection
@@ -146,9 +146,9 @@ Public NotInheritable Class SourceCompiler
 
 
           ' GetMethod returns Nothing when no public method has this name.
-          mMethod1 = CType(mType.GetMethod("Load_File_Data"), MethodInfo)
+          mLoadFileDataMethod = mType.GetMethod("Load_File_Data")
 
-          mMethod2 = CType(mType.GetMethod("Run_SQL_And_Return_Results"), MethodInfo)
+          mRunSqlMethod = mType.GetMethod("Run_SQL_And_Return_Results")
 
         Else
 
@@ -174,7 +174,7 @@ Public NotInheritable Class SourceCompiler
   End Sub
 
   ''' <summary>
-  ''' Only valid after a Compile with no errors; otherwise mMethod1 is Nothing.
+  ''' Only valid after a Compile with no errors; otherwise mLoadFileDataMethod is Nothing.
   ''' </summary>
   Public Sub Run()
 
@@ -182,7 +182,7 @@ Public NotInheritable Class SourceCompiler
 
       ' Invoke wraps script errors in TargetInvocationException, so only that wrapper's message is
       ' rethrown.
-      mMethod1.Invoke(mSubClass, Nothing)
+      mLoadFileDataMethod.Invoke(mSubClass, Nothing)
 
     Catch e As Exception
 
@@ -198,8 +198,6 @@ Public NotInheritable Class SourceCompiler
   Public Function [Call](sLoadSQL As String, _
       sStatus As String) As Object
 
-    Dim result As Object = Nothing
-
     Dim parms(1) As Object
 
     Try
@@ -208,9 +206,7 @@ Public NotInheritable Class SourceCompiler
 
       parms(1) = sStatus
 
-      result = mMethod2.Invoke(mSubClass, parms)
-
-      Return result
+      Return mRunSqlMethod.Invoke(mSubClass, parms)
 
     Catch e As Exception
 

@@ -4,7 +4,7 @@ Partial Public Class SplashForm
 
   Private components As System.ComponentModel.IContainer
 
-  Private TextBoxDesc As System.Windows.Forms.Label
+  Private LabelDesc As System.Windows.Forms.Label
 
   Protected Overrides Sub Dispose(disposing As Boolean)
 
@@ -24,26 +24,26 @@ Partial Public Class SplashForm
 
   Private Sub InitializeComponent()
 
-    Me.TextBoxDesc = New Label
+    Me.LabelDesc = New Label
 
     Me.SuspendLayout()
 
     '
-    'TextBoxDesc
+    'LabelDesc
     '
-    Me.TextBoxDesc.Font = New System.Drawing.Font("Trebuchet MS", _
+    Me.LabelDesc.Font = New System.Drawing.Font("Trebuchet MS", _
     14.0!, System.Drawing.FontStyle.Bold, _
     System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 
-    Me.TextBoxDesc.Location = New System.Drawing.Point(12, 9)
+    Me.LabelDesc.Location = New System.Drawing.Point(12, 9)
 
-    Me.TextBoxDesc.Name = "TextBoxDesc"
+    Me.LabelDesc.Name = "LabelDesc"
 
-    Me.TextBoxDesc.Size = New System.Drawing.Size(414, 123)
+    Me.LabelDesc.Size = New System.Drawing.Size(414, 123)
 
-    Me.TextBoxDesc.TabIndex = 0
+    Me.LabelDesc.TabIndex = 0
 
-    Me.TextBoxDesc.TextAlign = _
+    Me.LabelDesc.TextAlign = _
       System.Drawing.ContentAlignment.MiddleCenter
 
     '
@@ -59,7 +59,7 @@ Partial Public Class SplashForm
 
     Me.ControlBox = False
 
-    Me.Controls.Add(Me.TextBoxDesc)
+    Me.Controls.Add(Me.LabelDesc)
 
     Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
 

@@ -11,7 +11,7 @@ Public Class SplashForm
   ''' </summary>
   Public Sub SetMessage(sMessage As String)
 
-    Me.TextBoxDesc.Text = sMessage
+    Me.LabelDesc.Text = sMessage
 
   End Sub
 
