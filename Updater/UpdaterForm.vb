@@ -22,13 +22,13 @@ Public Class UpdaterForm
     End Sub
 
     Public Sub WaitForOtherInstances()
-        Dim aantal As Integer = 0
-        Do Until (Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length <= 1) Or aantal >= 30
+        Dim seconds As Integer = 0
+        Do Until (Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length <= 1) Or seconds >= 30
             Thread.Sleep(1000)
-            aantal = aantal + 1
+            seconds = seconds + 1
         Loop
 
-        If aantal >= 30 Then
+        If seconds >= 30 Then
             MsgBox(StringTable.A(-1771464520), MsgBoxStyle.Exclamation, StringTable.A(-1771464326))
             Me.Close()
         End If
@@ -36,13 +36,13 @@ Public Class UpdaterForm
     End Sub
 
     Public Sub WaitForProcessExit(ByVal sProc As String)
-        Dim aantal As Integer = 0
-        Do Until (Process.GetProcessesByName(sProc).Length <= 0) Or aantal >= 30
+        Dim seconds As Integer = 0
+        Do Until (Process.GetProcessesByName(sProc).Length <= 0) Or seconds >= 30
             Thread.Sleep(1000)
-            aantal = aantal + 1
+            seconds = seconds + 1
         Loop
 
-        If aantal >= 30 Then
+        If seconds >= 30 Then
             MsgBox(StringTable.A(-1771464438) & sProc & StringTable.A(-1771464418), MsgBoxStyle.Exclamation, StringTable.A(-1771464326))
             Me.Close()
         End If
@@ -142,7 +142,7 @@ Public Class UpdaterForm
 
         mverint = Int(Mid(modstr, 1, pos))
 
-        Return (mverint)
+        Return mverint
     End Function
 
     Public Function GetMinorVersion(ByVal myver As String) As Integer
@@ -156,7 +156,7 @@ Public Class UpdaterForm
 
         mverint = Int(Mid(modstr, pos + 2))
 
-        Return (mverint)
+        Return mverint
     End Function
 
     Public Function IsOlderVersion(ByVal currentversion As String, ByVal compareversion As String) As Boolean
@@ -171,7 +171,7 @@ Public Class UpdaterForm
             End If
         End If
 
-        Return (retval)
+        Return retval
     End Function
 
     Public Sub RunUpdate()
@@ -272,15 +272,15 @@ Public Class UpdaterForm
 
             If Me.newdb = StringTable.A(-1771463223) Then
 
-                Dim tmpint As Integer = 0
-                While tmpint = 0
+                Dim ready As Integer = 0
+                While ready = 0
                     If Directory.Exists(Me.tempdir) Then
                         If File.Exists(Me.tempdir & StringTable.A(-1771463805) & Path.DirectorySeparatorChar & StringTable.A(-1771463790)) Then
                             prodver = FileVersionInfo.GetVersionInfo(Me.tempdir & StringTable.A(-1771463805) & Path.DirectorySeparatorChar & StringTable.A(-1771463790)).FileVersion
                             If Me.IsOlderVersion(prodver, Me.myver) Then
                                 Me.Lblstatus.Text = StringTable.A(-1771463266)
                             Else
-                                tmpint = -1
+                                ready = -1
                             End If
                         Else
                             Me.Lblstatus.Text = StringTable.A(-1771463266)
@@ -353,32 +353,30 @@ Public Class UpdaterForm
 
             If Me.IsOlderVersion(prodver, StringTable.A(-1771462962)) Then
                 Dim dbsqliteexp As SQLiteException
-                Dim dbex As ApplicationException
                 Dim tranexcp As SQLiteException
                 Dim cd2ex As SQLiteException
 
-                Dim tablezero(4) As String
-                tablezero(2) = StringTable.A(-1771462948)
+                Dim restrictions(4) As String
+                restrictions(2) = StringTable.A(-1771462948)
                 Try
-                    dttable = conn.GetSchema(StringTable.A(-1771462933), tablezero)
+                    dttable = conn.GetSchema(StringTable.A(-1771462933), restrictions)
                 Catch dbsqliteexp
                     Me.Lblstatus.Text = StringTable.A(-1771462919)
                     Me.WriteLogEntry(StringTable.A(-1771462997))
 
-                    dbex = New ApplicationException(StringTable.A(-1771462820) + dbsqliteexp.Message)
-                    Throw dbex
+                    Throw New ApplicationException(StringTable.A(-1771462820) + dbsqliteexp.Message)
 
                 End Try
 
-                Dim aantal As Integer = 0
-                For iii As Integer = 0 To dttable.Rows.Count - 1
-                    row = dttable.Rows(iii)
+                Dim columnFound As Integer = 0
+                For i As Integer = 0 To dttable.Rows.Count - 1
+                    row = dttable.Rows(i)
                     If row(3) = StringTable.A(-1771462813) Then
-                        aantal = -1
+                        columnFound = -1
                     End If
                 Next
 
-                If aantal = 0 Then
+                If columnFound = 0 Then
                     Dim tran As SQLiteTransaction
                     tran = conn.BeginTransaction
 
@@ -389,8 +387,7 @@ Public Class UpdaterForm
                         tran.Rollback()
                         Me.Lblstatus.Text = StringTable.A(-1771462919)
                         Me.WriteLogEntry(StringTable.A(-1771462856))
-                        dbex = New ApplicationException(StringTable.A(-1771462820) + tranexcp.Message)
-                        Throw dbex
+                        Throw New ApplicationException(StringTable.A(-1771462820) + tranexcp.Message)
                     End Try
 
                     cmd.CommandText = StringTable.A(-1771462676)
@@ -401,8 +398,7 @@ Public Class UpdaterForm
                         tran.Rollback()
                         Me.Lblstatus.Text = StringTable.A(-1771462919)
                         Me.WriteLogEntry(StringTable.A(-1771462762))
-                        dbex = New ApplicationException(StringTable.A(-1771462820) + cd2ex.Message)
-                        Throw dbex
+                        Throw New ApplicationException(StringTable.A(-1771462820) + cd2ex.Message)
                     End Try
 
                     tran.Commit()
