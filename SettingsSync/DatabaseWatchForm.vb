@@ -117,7 +117,6 @@ Partial Public Class DatabaseWatchForm
 
         ' Get the number of rows to process for the progress bar
         Dim myCommand As SQLiteCommand = myConnection.CreateCommand()
-        myCommand = myConnection.CreateCommand()
         If RunAsAdminCheckBox.Checked Then
             myCommand.CommandText = CountSQL
         Else

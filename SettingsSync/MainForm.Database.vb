@@ -83,7 +83,7 @@ Partial Public Class MainForm
         command.Dispose()
         connection.Close()
 
-        Return (results)
+        Return results
     End Function
 
     ''' <summary>
